@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Data;
 using System.Linq;
 using System.Xml;
+using com.quaderel.api;
 
 /// <summary>
 /// Every public call follows the same steps. It builds a string-to-string parameter map, sends it

@@ -84,6 +84,14 @@ namespace com.quaderel.api
         }
         public static void HandleError(string p)
         {
+            // The .xml endpoints reply in XML text, read as XML; the .json endpoints in JSON.
+            if (p.TrimStart().StartsWith("<"))
+            {
+                XmlDocument xmlDoc = new XmlDocument();
+                xmlDoc.LoadXml(p);
+                HandleError(xmlDoc);
+                return;
+            }
             JavaScriptSerializer jsSerializer = new JavaScriptSerializer();
             Dictionary<string, object> tempDictionary = jsSerializer.Deserialize<Dictionary<string, object>>(p);
             HandleError(tempDictionary);
