@@ -372,6 +372,190 @@ End Class
 Partial Public Class PlaceholderCommand
     Implements IExternalCommand
 
+    ''' <summary>
+    ''' Implementation of Revit External Command interface.
+    ''' Reads an .exr file exported from this project and changed in ETABS, SAFE or SAP2000, and
+    ''' updates the project from it.
+    ''' </summary>
+    Public Function Execute(ByVal commandData As ExternalCommandData, ByRef message As String, ByVal unused As ElementSet) As Result Implements IExternalCommand.Execute
+
+        ' This command moves, resizes, retypes, deletes and adds the elements that changed. It
+        ' runs under an automatic transaction, which Revit commits on Succeeded and rolls back
+        ' otherwise, so a cancel or a failure leaves the project as it was. As in the exports, once
+        ' the licence has been checked every exit path calls ReleaseLicense, and once the log and
+        ' XML files are open every exit path also closes the log, writes the XML elements and
+        ' closes the XML file, in that order.
+        Try
+
+            'this sets the document to "new document" in revitdbutils
+            RevitDBUtils.SharedFileDefined = False
+
+            'this sets if the user cancels on any form
+            FormCancelled = False
+
+            ' A progress form left from an earlier import must not be closed again below.
+            StatusForm = Nothing
+
+            '*  Get the application
+            '*
+            '**********************************************************
+            SetRevitApplication(commandData.Application)
+            If (RevitDBUtils.CheckMatchingRevitVersion(commandData) = False) Then
+                Return Result.Failed
+            End If
+
+            '*  Check if dictionary for parameter mapping feature is initialized
+            '*
+            '*****************************************************************
+            If (RevitDBUtils.InitializeInternationalToEnglishFamilyAndParameterDictionary() = False) Then
+                Return Result.Failed
+            End If
+
+            '*  Check on License
+            '*
+            '**********************************************************
+            InitializeLevel()
+            CheckOnLicense()
+            If LicenseError() Then
+                ReleaseLicense()
+                Return Result.Failed
+            End If
+            Dim s_Model As modVer3.S_AutoDeskModel = New modVer3.S_AutoDeskModel
+            s_Model.Initialize()
+            Dim bReturn As Boolean
+            Dim sFileName As String
+            Dim sEXRFileName As String
+
+            sFileName = commandData.Application.ActiveUIDocument.Document.PathName
+
+            '*  Choose the .exr file; nothing is open yet, so a cancel only releases the licence
+            '*
+            '*************************************************
+            sEXRFileName = ImportEXRDialog(sFileName)
+            If sEXRFileName = "" Then
+                ReleaseLicense()
+                Return Result.Cancelled
+            End If
+
+            '*  Read the model; OpenAutoDeskModel has already told the user why a version is refused
+            '*
+            '*************************************************
+            bReturn = OpenAutoDeskModelFile(s_Model, sEXRFileName)
+            If Not bReturn Then
+                ReleaseLicense()
+                Return Result.Failed
+            End If
+
+            '*  Log and XML files, named after the project as in the exports
+            '*
+            '*************************************************
+            If sFileName = "" Then
+                LogFileName = System.IO.Path.Combine(GetTempPath(), "ZenleLixXRevit.EXRlog")
+            Else
+                LogFileName = System.IO.Path.ChangeExtension(sFileName, "EXRlog")
+            End If
+            OpenLogFile(s_Model, sEXRFileName, "imported to update Revit Structure project")
+            OpenXMLFile()
+
+            '*  The shared parameters the members carry ("ETABS GUID", "SAP2000 Name")
+            '*************************************************
+            RevitDBUtils.SharedParametersFileName = System.IO.Path.Combine(GetThisDLLPath(), "ZenleLixXRevit Shared Parameters.txt")
+            If Not RevitDBUtils.CreateSharedparameterFile() Then
+                AddWarning("", 0, "Unable to define the shared parameters in '" & RevitDBUtils.SharedParametersFileName & "'")
+            End If
+
+            ' A file written for selected objects updates the elements selected now, as the update
+            ' export starts from the selection; with nothing selected the whole project is searched.
+            DoRevitSelectedItemsOnly = s_Model.SelectedObjectOnly <> 0 AndAlso
+                commandData.Application.ActiveUIDocument.Selection.GetElementIds().Count > 0
+
+            '*  Project levels, materials, types, families and loads the update works from
+            '*************************************************
+            If Not ImportInitialize(s_Model) Then
+                CloseLogFile()
+                WriteXMLElements()
+                CloseXMLFile()
+                ReleaseLicense()
+                Return Result.Failed
+            End If
+            ImportAddZENLELIXMaterial(s_Model, False)
+
+            '*  Revit members that the analysis model meshed into several pieces
+            '*************************************************
+            GetRevitAndETABSLineMappingList(s_Model)
+            GetRevitAndETABSFloorMappingList(s_Model)
+            GetRevitAndETABSWallMappingList(s_Model)
+
+            '*  The Revit types chosen for the frame, floor and wall sections of the file
+            '*************************************************
+            Dim columnSections As New SortedDictionary(Of String, modVer3.rvtSection)(StringComparer.OrdinalIgnoreCase)
+            Dim beamSections As New SortedDictionary(Of String, modVer3.rvtSection)(StringComparer.OrdinalIgnoreCase)
+            Dim braceSections As New SortedDictionary(Of String, modVer3.rvtSection)(StringComparer.OrdinalIgnoreCase)
+            Dim precastSlabBeamSections As New SortedDictionary(Of String, modVer3.rvtSection)(StringComparer.OrdinalIgnoreCase)
+            ImportGetZENLELIXSections(s_Model, columnSections, beamSections, braceSections, precastSlabBeamSections)
+            ImportGetCSIFloorSections(s_Model, False)
+            ImportGetCSIWallSections(s_Model, False)
+
+            ' The file holds loads in kip and ft; they are converted once, before any pass reads them.
+            AdjustLoadsBeforeCreationInRevit(s_Model.NumberRevitPointLoads, s_Model.RevitPointLoads, s_Model.NumberRevitLineLoads, s_Model.RevitLineLoads, s_Model.NumberRevitAreaLoads, s_Model.RevitAreaLoads)
+
+            '*  Update options and mappings; Cancel or closing the form gives Cancel
+            '*************************************************
+            Dim updateForm As New frmUpdate
+            updateForm.m_AutoDeskModel = s_Model
+            Dim updateResult As DialogResult = updateForm.ShowDialog()
+            updateForm.Dispose()
+            If updateResult <> DialogResult.OK Then
+                CloseLogFile()
+                WriteXMLElements()
+                CloseXMLFile()
+                ReleaseLicense()
+                Return Result.Cancelled
+            End If
+
+            ' The chosen frame types are loaded or made and listed as the project's types, which the
+            ' member passes assign. That routine reports on the progress form of the new import.
+            StatusForm = New ETABsExportNewModelForm
+            StatusForm.Show()
+            ImportAddZENLELIXSections(columnSections, beamSections, braceSections, precastSlabBeamSections)
+            StatusForm.Close()
+            StatusForm = Nothing
+
+            ' The status form runs UpDateDataToRevitApplication from its Shown handler. The update
+            ' passes write to this module-level form.
+            sForm = New FrmStatus()
+            sForm.mDoingImport = True
+            sForm.mUpdateEtabsModel = False
+            sForm.m_AutodeskModel = s_Model
+            sForm.ShowDialog()
+            sForm.Dispose()
+            If FormCancelled = True Then
+                CloseLogFile()
+                WriteXMLElements()
+                CloseXMLFile()
+                ReleaseLicense()
+                Return Result.Cancelled
+            End If
+
+            CloseLogFile()
+            WriteXMLElements()
+            CloseXMLFile()
+            ReleaseLicense()
+            Return Result.Succeeded
+
+        Catch ex As Exception
+
+            ' OverAllGlobalError closes the files and releases the licence; WrapUpEXRImport also
+            ' closes the progress form if it is open. Failed makes Revit roll back what was already
+            ' changed.
+            OverAllGlobalError(ex, "update Revit Structure project")
+            WrapUpEXRImport()
+            Return Result.Failed
+
+        End Try
+
+    End Function
+
 End Class
 
 Public Class WallAndBraceCounter
@@ -806,6 +990,211 @@ End Class
 <Regeneration(RegenerationOption.Manual)> _
 Partial Public Class clsZENLELIXNewModel
     Implements Autodesk.Revit.UI.IExternalCommand
+
+    ''' <summary>
+    ''' Reads an .exr exchange file and builds its model in the open Revit Structure project.
+    ''' </summary>
+    Public Function Execute(ByVal commandData As ExternalCommandData, ByRef message As String, ByVal unused As ElementSet) As Result Implements IExternalCommand.Execute
+
+        ' This command builds the model of an .exr file in the open project. It runs under an
+        ' automatic transaction, which Revit commits on Succeeded and rolls back otherwise, so a
+        ' cancel or a failure leaves the project as it was. As in the exports, once the licence has
+        ' been checked every exit path calls ReleaseLicense, and once the log and XML files are
+        ' open every exit path also closes the log, writes the XML elements and closes the XML file
+        ' (WrapUpEXRImport, which first closes the progress form).
+        Try
+
+            'this sets the document to "new document" in revitdbutils
+            RevitDBUtils.SharedFileDefined = False
+
+            'this sets if the user cancels on any form
+            FormCancelled = False
+
+            ' A progress form left from an earlier run must not be closed again by WrapUpEXRImport.
+            StatusForm = Nothing
+
+            '*  Get the application
+            '*
+            '**********************************************************
+            SetRevitApplication(commandData.Application)
+            If (RevitDBUtils.CheckMatchingRevitVersion(commandData) = False) Then
+                Return Result.Failed
+            End If
+
+            '*  Check if dictionary for parameter mapping feature is initialized
+            '*
+            '*****************************************************************
+            If (RevitDBUtils.InitializeInternationalToEnglishFamilyAndParameterDictionary() = False) Then
+                Return Result.Failed
+            End If
+
+            '*  Check on License
+            '*
+            '**********************************************************
+            InitializeLevel()
+            CheckOnLicense()
+            If LicenseError() Then
+                ReleaseLicense()
+                Return Result.Failed
+            End If
+            Dim s_Model As modVer3.S_AutoDeskModel = New modVer3.S_AutoDeskModel
+            s_Model.Initialize()
+            Dim bReturn As Boolean
+            Dim sFileName As String
+            Dim sEXRFileName As String
+
+            sFileName = commandData.Application.ActiveUIDocument.Document.PathName
+
+            '*  Choose the .exr file; nothing is open yet, so a cancel only releases the licence
+            '*
+            '*************************************************
+            sEXRFileName = ImportEXRDialog(sFileName)
+            If sEXRFileName = "" Then
+                ReleaseLicense()
+                Return Result.Cancelled
+            End If
+
+            '*  Read the model; OpenAutoDeskModel has already told the user why a version is refused
+            '*
+            '*************************************************
+            bReturn = OpenAutoDeskModelFile(s_Model, sEXRFileName)
+            If Not bReturn Then
+                ReleaseLicense()
+                Return Result.Failed
+            End If
+
+            '*  Log and XML files, named after the project as in the exports
+            '*
+            '*************************************************
+            If sFileName = "" Then
+                LogFileName = System.IO.Path.Combine(GetTempPath(), "ZenleLixXRevit.EXRlog")
+            Else
+                LogFileName = System.IO.Path.ChangeExtension(sFileName, "EXRlog")
+            End If
+            ' The model is passed so that the log names the program that wrote the file.
+            OpenLogFile(s_Model, sEXRFileName, "imported to create new Revit Structure project")
+            OpenXMLFile()
+
+            '*  The shared parameters the new elements carry ("ETABS GUID", "SAP2000 Name",
+            '*  "Computed Slope"); without them those values are not stored, but the model still is
+            '*************************************************
+            RevitDBUtils.SharedParametersFileName = System.IO.Path.Combine(GetThisDLLPath(), "ZenleLixXRevit Shared Parameters.txt")
+            If Not RevitDBUtils.CreateSharedparameterFile() Then
+                AddWarning("", 0, "Unable to define the shared parameters in '" & RevitDBUtils.SharedParametersFileName & "'")
+            End If
+
+            '*  Project levels, materials, types, families and loads the import works from
+            '*************************************************
+            If Not ImportInitialize(s_Model) Then
+                WrapUpEXRImport()
+                Return Result.Failed
+            End If
+
+            ' The routines below write their progress to the label of this form, so it stays open
+            ' without blocking until WrapUpEXRImport closes it.
+            StatusForm = New ETABsExportNewModelForm
+            StatusForm.Show()
+
+            '*  Materials
+            '*************************************************
+            If Not ImportAddZENLELIXMaterial(s_Model, True) Then
+                AddWarning("", 0, "No structural material in the project to base the imported materials on")
+            End If
+
+            '*  Frame sections, then the user's choice of Revit types for them
+            '*************************************************
+            Dim columnSections As New SortedDictionary(Of String, modVer3.rvtSection)(StringComparer.OrdinalIgnoreCase)
+            Dim beamSections As New SortedDictionary(Of String, modVer3.rvtSection)(StringComparer.OrdinalIgnoreCase)
+            Dim braceSections As New SortedDictionary(Of String, modVer3.rvtSection)(StringComparer.OrdinalIgnoreCase)
+            Dim precastSlabBeamSections As New SortedDictionary(Of String, modVer3.rvtSection)(StringComparer.OrdinalIgnoreCase)
+            ImportGetZENLELIXSections(s_Model, columnSections, beamSections, braceSections, precastSlabBeamSections)
+            If columnSections.Count + beamSections.Count + braceSections.Count + precastSlabBeamSections.Count > 0 Then
+                ' The form edits the Selected*Types dictionaries in place. Its Cancel does not set
+                ' FormCancelled, so the dialog result is what tells a cancel.
+                Dim frameForm As New frmFrameMapping
+                frameForm.mAddingEtabsModelAsNewRevitModel = True
+                frameForm.mSelectedColumnTypes = SelectedColumnTypes
+                frameForm.mSelectedBeamTypes = SelectedBeamTypes
+                frameForm.mSelectedBraceTypes = SelectedBraceTypes
+                frameForm.mSelectedPrecastSlabBeamTypes = SelectedPrecastSlabBeamTypes
+                Dim frameResult As DialogResult = frameForm.ShowDialog()
+                frameForm.Dispose()
+                If frameResult = DialogResult.Cancel Then
+                    WrapUpEXRImport()
+                    Return Result.Cancelled
+                End If
+            End If
+            ImportAddZENLELIXSections(columnSections, beamSections, braceSections, precastSlabBeamSections)
+
+            '*  Levels and grids
+            '*************************************************
+            ImportAddCSILevel(s_Model.NumberRevitLevels, s_Model.RevitLevels)
+            ImportAddCSIGrid(s_Model.NumberRevitGrids, s_Model.RevitGrids)
+
+            '*  Columns, beams and braces
+            '*************************************************
+            Dim frameIds As SortedDictionary(Of Integer, ElementId) = ImportAddCSILines(s_Model)
+            AdjustNewBraceReleases(s_Model, frameIds)
+
+            '*  Floors and their openings; the floor types are settled before any floor is made
+            '*************************************************
+            ImportGetCSIFloorCompositeDecks(s_Model)
+            ImportGetCSIFloorSections(s_Model, False)
+            If ZENLELIXFloorSectionXRefrence.Count > 0 Then
+                ' Like the wall form below, it writes the user's choices straight into the
+                ' cross-reference the floor creators read.
+                Dim floorForm As New frmFloorMapping
+                floorForm.mZENLELIXFloorSectionXRefrence = ZENLELIXFloorSectionXRefrence
+                Dim floorResult As DialogResult = floorForm.ShowDialog()
+                floorForm.Dispose()
+                If floorResult = DialogResult.Cancel Then
+                    WrapUpEXRImport()
+                    Return Result.Cancelled
+                End If
+            End If
+            Dim floorIds As SortedDictionary(Of Integer, ElementId) = ImportAddZENLELIXFloor(s_Model, s_Model.NumberRevitFloors, s_Model.RevitFloors, s_Model.RevitArcs)
+            ImportAddZENLELIXFloorOpenings(s_Model.NumberRevitFloors, s_Model.RevitFloors, floorIds)
+
+            '*  Walls and their openings
+            '*************************************************
+            ImportGetCSIWallSections(s_Model, False)
+            If ZENLELIXWallSectionXRefrence.Count > 0 Then
+                Dim wallForm As New frmWallMapping
+                wallForm.mZENLELIXWallSectionXRefrence = ZENLELIXWallSectionXRefrence
+                Dim wallResult As DialogResult = wallForm.ShowDialog()
+                wallForm.Dispose()
+                If wallResult = DialogResult.Cancel Then
+                    WrapUpEXRImport()
+                    Return Result.Cancelled
+                End If
+            End If
+            Dim wallIds As SortedDictionary(Of Integer, ElementId) = ImportAddCSIWall(s_Model, s_Model.NumberRevitWalls, s_Model.RevitWalls, s_Model.RevitArcs)
+            ImportAddCSIWallOpenings(s_Model.NumberRevitWalls, s_Model.RevitWalls, wallIds)
+
+            '*  Loads: the cases first, because the combinations and the loads find them by name;
+            '*  the loads are converted from kip and ft once, just before they are created
+            '*************************************************
+            ImportAddCSILoadCase(s_Model.NumberRevitLoadCases, s_Model.RevitLoadCases)
+            ImportAddCSILoadCombo(s_Model.NumberRevitLoadCombos, s_Model.RevitLoadCombos)
+            AdjustLoadsBeforeCreationInRevit(s_Model.NumberRevitPointLoads, s_Model.RevitPointLoads, s_Model.NumberRevitLineLoads, s_Model.RevitLineLoads, s_Model.NumberRevitAreaLoads, s_Model.RevitAreaLoads)
+            ImportAddCSIPointLoads(s_Model.NumberRevitPointLoads, s_Model.RevitPointLoads)
+            ImportAddCSILineLoads(s_Model.NumberRevitLineLoads, s_Model.RevitLineLoads)
+            ImportAddCSIAreaLoads(s_Model.NumberRevitAreaLoads, s_Model.RevitAreaLoads, s_Model.RevitArcs)
+
+            WrapUpEXRImport()
+            Return Result.Succeeded
+
+        Catch ex As Exception
+
+            ' OverAllGlobalError already closes the files and releases the licence; the progress
+            ' form still has to be closed. Failed makes Revit roll back what was already imported.
+            OverAllGlobalError(ex, "create new Revit Structure project")
+            WrapUpEXRImport()
+            Return Result.Failed
+
+        End Try
+
+    End Function
 
 End Class
 

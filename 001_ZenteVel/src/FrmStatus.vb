@@ -53,7 +53,8 @@ Friend Class FrmStatus
 
 
         If Not mDoingImport Then
-            Text = "Exporting to Create New ETABS SAFE or SAP2000 Model"
+            ' The update command sets its own title before showing the form.
+            If Not mUpdateEtabsModel Then Text = "Exporting to Create New ETABS SAFE or SAP2000 Model"
 
         Else
             Text = "Updating Existing Revit Structure Project From ETABS SAFE or SAP2000"

@@ -222,7 +222,7 @@ Module RevitDBUtils
 
         ' Both indexer lookups find their keys here, because the earlier checks guarantee the line
         ' holds at least one "=" and one quote.
-        If Not (charCounts("="c) = 1) And Not (charCounts("'"c) = 4) Then
+        If Not (charCounts("="c) = 1) Or Not (charCounts("'"c) = 4) Then
             lineIgnored = True
             Return False
         End If
@@ -609,8 +609,8 @@ Module RevitDBUtils
 
     Private Sub AddFamilyFileNamesToDictionary(ByVal aLibraryDir As String, ByVal familyFilenames As SortedDictionary(Of String, String))
         ' The depth counter is Static, so every call shares one value, including the top-level
-        ' calls from both library scans. It goes back to its starting value only when each
-        ' recursion completes. A folder reached at depth 10 is skipped, so files are read from the
+        ' calls from both library scans. It goes back to its starting value when each
+        ' recursion ends, even by an exception. A folder reached at depth 10 is skipped, so files are read from the
         ' start folder and at most nine levels below it.
         Static nDepth As Integer = 0
 
@@ -647,11 +647,15 @@ Module RevitDBUtils
         nDepth = nDepth + 1
         Dim subDirectories() As String
         Dim subDirectory As String
-        subDirectories = Directory.GetDirectories(aLibraryDir)
-        For Each subDirectory In subDirectories
-            AddFamilyFileNamesToDictionary(subDirectory, familyFilenames)
-        Next
-        nDepth = nDepth - 1
+        ' Finally restores the depth when a sub-folder scan throws, so later scans start from 0.
+        Try
+            subDirectories = Directory.GetDirectories(aLibraryDir)
+            For Each subDirectory In subDirectories
+                AddFamilyFileNamesToDictionary(subDirectory, familyFilenames)
+            Next
+        Finally
+            nDepth = nDepth - 1
+        End Try
 
     End Sub
 
@@ -1312,6 +1316,20 @@ Module RevitDBUtils
         If efield Is Nothing Then Return Nothing
         Ent.[Set](Of System.Collections.Generic.IList(Of String))(efield, gs)
         Return Ent
+    End Function
+
+    ''' <summary>
+    ''' The built-in parameter of that name (as the enum spells it, e.g. "ALL_MODEL_COMMENTS"), or
+    ''' INVALID when Revit has none, so that Element.Parameter gives Nothing for it.
+    ''' </summary>
+    Friend Function FindParameterBuiltInId(ByVal paramName As String) As Autodesk.Revit.DB.BuiltInParameter
+
+        Dim bip As Autodesk.Revit.DB.BuiltInParameter
+        If [Enum].TryParse(paramName, False, bip) AndAlso [Enum].IsDefined(GetType(Autodesk.Revit.DB.BuiltInParameter), bip) Then
+            Return bip
+        End If
+        Return Autodesk.Revit.DB.BuiltInParameter.INVALID
+
     End Function
 
     ''' <summary>

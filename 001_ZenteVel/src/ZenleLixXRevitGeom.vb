@@ -585,4 +585,39 @@ Module ZenleLixXRevitGeom
 
       End Function
    End Class
+
+   ''' <summary>
+   ''' The bounding box of an object's points, as FillLimit fills it.
+   ''' </summary>
+   Public Structure udtObjectLimit
+      Dim xmin As Double
+      Dim xmax As Double
+      Dim ymin As Double
+      Dim ymax As Double
+      Dim zmin As Double
+      Dim zmax As Double
+
+      'Purpose:   Resets all six bounds to 0
+      Sub initialize()
+         xmin = 0
+         xmax = 0
+         ymin = 0
+         ymax = 0
+         zmin = 0
+         zmax = 0
+      End Sub
+   End Structure
+
+   ''' <summary>
+   ''' One curve of a loop found by ConnectAreaCurves, with the end the walk leaves it from.
+   ''' </summary>
+   Public Class CurveAndStartPoint
+      Friend mCurve As Curve
+      Friend mstartPoint As XYZ
+
+      Friend Sub New(ByVal aCurve As Curve, ByVal startPoint As XYZ)
+         mCurve = aCurve
+         mstartPoint = startPoint
+      End Sub
+   End Class
 End Module

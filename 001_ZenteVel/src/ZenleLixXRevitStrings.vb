@@ -110,12 +110,13 @@ Public Module ZenleLixXRevitStrings
       Dim ReturnString As String = ""
 
       ' Fix truncates toward zero, and feet are written only when positive: 5.5 gives 5' - 6" and
-      ' -2.5 gives -6". Inches are rounded to two places after the split, so 5.9999 gives 5' -
-      ' 12".
+      ' -2.5 gives -6". Inches are rounded to two places after the split; 12" rounded up carries
+      ' to the feet, so 5.9999 gives 6' - 0".
       FeetNo = CInt(Fix(InValueInFt))
       FeetNumber = InValueInFt - FeetNo
       InchNo = FeetNumber * 12
       InchNo = Math.Round(InchNo, 2)
+      If InchNo = 12 Then FeetNo += 1 : InchNo = 0
       ReturnString = ""
       If FeetNo > 0 Then ReturnString = CStr(FeetNo) & "' - "
       ReturnString = ReturnString & CStr(InchNo) & """"

@@ -67,6 +67,7 @@ Partial Class frmFloorMapping
         '
         Me.ETABS_Section.HeaderText = "ETABS/SAFE/SAP2000 Section"
         Me.ETABS_Section.Name = "ETABS_Section"
+        Me.ETABS_Section.ReadOnly = True
         Me.ETABS_Section.Width = 275
         '
         'cboRevit_Section

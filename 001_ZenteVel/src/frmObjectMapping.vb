@@ -63,7 +63,7 @@ Friend Class frmObjectMapping
             Me.txt.Text = Me.txt.Text & "These line objects have" & " " & Trim(Str(countOfSections)) & " different sections." & Chr(13) & Chr(10)
         End If
 
-        Me.txt.Text = Me.txt.Text & "'" & Trim(sections) & "'" & " section will be used to upate " & CStr(Me.lstRevit.SelectedItem) & "."
+        Me.txt.Text = Me.txt.Text & "'" & Trim(sections) & "'" & " section will be used to update " & CStr(Me.lstRevit.SelectedItem) & "."
 
     End Sub
 

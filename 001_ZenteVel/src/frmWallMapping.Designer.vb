@@ -98,6 +98,7 @@ Partial Class frmWallMapping
         '
         Me.ETABS_Section.HeaderText = "ETABS/SAP2000 Section"
         Me.ETABS_Section.Name = "ETABS_Section"
+        Me.ETABS_Section.ReadOnly = True
         Me.ETABS_Section.Width = 275
         '
         'cboRevit_Section

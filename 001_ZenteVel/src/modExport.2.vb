@@ -492,6 +492,114 @@ NumberRevitProjectLineLoads = MaxRevitLineLoads Then
         End If
         Return (True)
     End Function
+
+    ''' <summary>
+    ''' Records one load combination with the name, element id (as text) and factor of each of
+    ''' its components, 1-based.
+    ''' </summary>
+    Private Function ExportOneLoadCombo(ByVal loadCombo As LoadCombination) As Boolean
+        If loadCombo Is Nothing Then Exit Function
+        XMLMainElementAdd("LoadCombo", "10", 0, Nothing, Nothing)
+        ' Same slot rule as load cases; the count must stay at or below MaxRevitLoadCombos.
+        NumberRevitProjectLoadCombos += 1
+        Try
+            Dim components As IList(Of LoadComponent) = loadCombo.GetComponents()
+            With RevitProjectLoadCombos(NumberRevitProjectLoadCombos)
+                .GUIDS.RevitGUID = loadCombo.UniqueId
+                .ID = loadCombo.Id.IntegerValue
+                .Name = loadCombo.Name
+                .NumberLoadCases = components.Count
+                ReDim .LoadCases(.NumberLoadCases)
+                ReDim .LoadCaseNos(.NumberLoadCases)
+                ReDim .Factors(.NumberLoadCases)
+                For index As Integer = 1 To .NumberLoadCases
+                    Dim caseId As ElementId = components(index - 1).LoadCaseOrCombinationId
+                    .LoadCases(index) = pApplication.ActiveUIDocument.Document.GetElement(caseId).Name
+                    .LoadCaseNos(index) = Trim(Str(caseId.IntegerValue))
+                    .Factors(index) = components(index - 1).Factor
+                Next
+            End With
+        Catch ex As Exception
+            AddWarning(ex.Message, loadCombo.Id.IntegerValue, "export load combination")
+            Return False
+        End Try
+        sForm.lstActivity.Items(12) = "  Total Load Combos Processed...(" & Trim(Str(NumberRevitProjectLoadCombos)) & "/" & Trim(Str(MaxRevitLoadCombos)) & ")"
+        sForm.lstActivity.Refresh()
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Records one area load in the form the import commands read (AddOneZENLELIXAreaLoad): the
+    ''' outline of its largest loop as curve points, 1-based, with the arc number of each side in
+    ''' ForceX; the unit normal of the outline as reference point 1; the load (ForceVector1) in
+    ''' LoadX, LoadY and LoadZ, which ConvertForceUnitsToKipAndFt converts. The reader reverses
+    ''' LoadZ when the normal points down, so LoadZ is written in that sense.
+    ''' </summary>
+    Private Function ExportOneAreaLoad(ByVal areaLoad As AreaLoad) As Boolean
+        If areaLoad Is Nothing Then Exit Function
+        XMLMainElementAdd("AreaLoad", "13", 0, Nothing, Nothing)
+        ' Same slot rule as load cases; the count must stay at or below MaxRevitAreaLoads.
+        NumberRevitProjectAreaLoads += 1
+        Try
+            Dim loops As IList(Of CurveLoop) = areaLoad.GetLoops()
+            Dim outline As rvtPlaneArea = ExportOneAreaOutline(New List(Of Curve)(loops(IndexOfLargestAreaLoadLoop(loops))))
+            Dim n As Integer = outline.NumberPoints
+            ' The normal of a closed polygon is the sum of the cross products of its successive
+            ' corners.
+            Dim normal As New XYZ(0, 0, 0)
+            For i As Integer = 1 To n
+                Dim j As Integer = If(i = n, 1, i + 1)
+                normal = normal + New XYZ(outline.Ptx(i), outline.Pty(i), outline.Ptz(i)).CrossProduct(New XYZ(outline.Ptx(j), outline.Pty(j), outline.Ptz(j)))
+            Next
+            normal = normal.Normalize
+            With RevitProjectAreaLoads(NumberRevitProjectAreaLoads)
+                .GUIDS.RevitGUID = areaLoad.UniqueId
+                .ID = areaLoad.Id.IntegerValue
+                RetrieveLoadETABSGUID(areaLoad, .GUIDS.ETABSGUID)
+                .LoadCaseName = areaLoad.LoadCaseName
+                .NumberCurvePoints = n
+                .CurvePointX = outline.Ptx
+                .CurvePointY = outline.Pty
+                .CurvePointz = outline.Ptz
+                ReDim .ForceX(n)
+                ReDim .ForceY(n)
+                ReDim .ForceZ(n)
+                For i As Integer = 1 To n
+                    .ForceX(i) = outline.arcNo(i)
+                Next
+                .NumberRefPoints = 1
+                .RefPointX = New Double() {0, normal.X}
+                .RefPointY = New Double() {0, normal.Y}
+                .RefPointZ = New Double() {0, normal.Z}
+                .area = PolygonArea3D(n, outline.Ptx, outline.Pty, outline.Ptz)
+                .LoadX = areaLoad.ForceVector1.X
+                .LoadY = areaLoad.ForceVector1.Y
+                .LoadZ = If(Math.Abs(normal.Z + 1) <= 0.01, -areaLoad.ForceVector1.Z, areaLoad.ForceVector1.Z)
+            End With
+        Catch ex As Exception
+            AddWarning(ex.Message, areaLoad.Id.IntegerValue, "export area load")
+            Return False
+        End Try
+        ' Progress shows for the first load, every 5th, and the last one expected, as for point
+        ' loads.
+        If (NumberRevitProjectAreaLoads = 1 Or NumberRevitProjectAreaLoads Mod 5 = 0) Or _
+NumberRevitProjectAreaLoads = MaxRevitAreaLoads Then
+            sForm.lstActivity.Items(11) = "  Total Area Loads Processed...(" & Trim(Str(NumberRevitProjectAreaLoads)) & "/" & Trim(Str(MaxRevitAreaLoads)) & ")"
+            sForm.lstActivity.Refresh()
+        End If
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Copies a load's ETABS GUID from its comments parameter, where the import commands store it,
+    ''' into etabsGuid. etabsGuid is left as it was when the load has no comment.
+    ''' </summary>
+    Private Sub RetrieveLoadETABSGUID(ByVal load As LoadBase, ByRef etabsGuid As String)
+        Dim commentsParameter As Parameter = load.Parameter(BuiltInParameter.ALL_MODEL_COMMENTS)
+        If commentsParameter IsNot Nothing AndAlso Not String.IsNullOrEmpty(commentsParameter.AsString) Then
+            etabsGuid = commentsParameter.AsString
+        End If
+    End Sub
 #End Region
 
 End Module

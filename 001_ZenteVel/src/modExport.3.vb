@@ -310,6 +310,16 @@ Partial Module modExport
         End Try
     End Function
 
+    ''' <summary>
+    ''' The older lookup of an element's ETABS GUID: the "ETABS GUID" shared parameter that the
+    ''' import commands write on members, walls, floors and grids. "" when the element has none.
+    ''' </summary>
+    Private Function RetrieveETABSGUID(ByVal elem As Element) As String
+        Dim etabsGuid As String = ""
+        RevitDBUtils.GetStringParameter(elem, "ETABS GUID", etabsGuid)
+        Return If(etabsGuid, "")
+    End Function
+
     'sub SetRvtLineEndPoints
     '---------------------------------------------------------------------------------------
     ' a sub for setting end point values within the RvtLines type

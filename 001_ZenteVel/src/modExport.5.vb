@@ -267,6 +267,277 @@ Partial Module modExport
     End Function
 
     ''' <summary>
+    ''' Records one level. Levels carry no ETABS GUID; the import commands store none on them.
+    ''' </summary>
+    Private Function ExportOneLevel(ByVal level As Level) As Boolean
+        If level Is Nothing Then Return False
+        XMLMainElementAdd("Level", "1", 0, Nothing, Nothing)
+        ' The counter moves before the Try, as for load cases. On a selection-only export every
+        ' level of the model may follow, so frmOptions sizes MaxRevitLevels from the whole model.
+        NumberRevitProjectLevels += 1
+        Try
+            With RevitProjectLevels(NumberRevitProjectLevels)
+                .GUIDS.RevitGUID = level.UniqueId
+                .ID = level.Id.IntegerValue
+                .Name = level.Name
+                .Elevation = level.Elevation
+            End With
+        Catch ex As Exception
+            AddWarning(ex.Message, level.Id.IntegerValue, "export level")
+            Return False
+        End Try
+        sForm.lstActivity.Items(2) = "  Total Levels Processed...(" & Trim(Str(NumberRevitProjectLevels)) & "/" & Trim(Str(MaxRevitLevels)) & ")"
+        sForm.lstActivity.Refresh()
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Records one grid by its end points. A curved grid also stores its arc (arcNo, IsCurved = 1)
+    ''' with the centre and the arc normal as origin and normal; a straight grid stores its start
+    ''' point and the horizontal normal of its vertical plane.
+    ''' </summary>
+    Private Function ExportOneGrid(ByVal grid As Grid) As Boolean
+        If grid Is Nothing Then Return False
+        XMLMainElementAdd("Grid", "3", 0, Nothing, Nothing)
+        NumberRevitProjectGrids += 1
+        Try
+            Dim gridCurve As Curve = grid.Curve
+            Dim startPoint As XYZ = gridCurve.GetEndPoint(0)
+            Dim endPoint As XYZ = gridCurve.GetEndPoint(1)
+            Dim origin As XYZ
+            Dim normal As XYZ
+            With RevitProjectGrids(NumberRevitProjectGrids)
+                .GUIDS.RevitGUID = grid.UniqueId
+                .GUIDS.ETABSGUID = RetrieveETABSGUID(grid)
+                .ID = grid.Id.IntegerValue
+                .Name = grid.Name
+                .StartPointX = startPoint.X
+                .StartPointY = startPoint.Y
+                .StartPointZ = startPoint.Z
+                .EndPointX = endPoint.X
+                .EndPointY = endPoint.Y
+                .EndPointZ = endPoint.Z
+                If TypeOf gridCurve Is Arc Then
+                    Dim gridArc As Arc = DirectCast(gridCurve, Arc)
+                    .IsCurved = 1
+                    .arcNo = ExportOneArc(gridArc)
+                    origin = gridArc.Center
+                    normal = gridArc.Normal
+                Else
+                    .IsCurved = 0
+                    .arcNo = 0
+                    origin = startPoint
+                    normal = XYZ.BasisZ.CrossProduct((endPoint - startPoint).Normalize)
+                End If
+                .OriginX = origin.X
+                .OriginY = origin.Y
+                .OriginZ = origin.Z
+                .normalX = normal.X
+                .normalY = normal.Y
+                .normalZ = normal.Z
+            End With
+        Catch ex As Exception
+            AddWarning(ex.Message, grid.Id.IntegerValue, "export grid")
+            Return False
+        End Try
+        sForm.lstActivity.Items(3) = "  Total Grids Processed...(" & Trim(Str(NumberRevitProjectGrids)) & "/" & Trim(Str(MaxRevitGrids)) & ")"
+        sForm.lstActivity.Refresh()
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Records one wall from its analytical outline. Walls without an analytical model were not
+    ''' counted (FindNumberOfEntities) and are skipped.
+    ''' </summary>
+    Private Function ExportOneWall(ByVal wall As Wall) As Boolean
+        If wall Is Nothing Then Return False
+        Dim analyticalModel As AnalyticalModel = wall.GetAnalyticalModel
+        If analyticalModel Is Nothing Then Return False
+        XMLMainElementAdd("Wall", "2", 0, Nothing, Nothing)
+        NumberRevitProjectWalls += 1
+        Try
+            Dim outline As rvtPlaneArea = ExportOneAreaOutline(analyticalModel.GetCurves(AnalyticalCurveType.ActiveCurves))
+            With RevitProjectWalls(NumberRevitProjectWalls)
+                .GUIDS.RevitGUID = wall.UniqueId
+                .GUIDS.ETABSGUID = RetrieveETABSGUID(wall)
+                .ID = wall.Id.IntegerValue
+                .Name = wall.Name
+                .NumberPoints = outline.NumberPoints
+                .X = outline.Ptx
+                .PointY = outline.Pty
+                .PointZ = outline.Ptz
+                .NumberAreas = 1
+                ReDim .Areas(1)
+                .Areas(1) = outline
+                ExportOneHostSection(wall.WallType, .Thickness, .Section)
+                .MatNo = .Section.MatNo
+                .IsOpening = 0
+            End With
+        Catch ex As Exception
+            AddWarning(ex.Message, wall.Id.IntegerValue, "export wall")
+            Return False
+        End Try
+        sForm.lstActivity.Items(5) = "  Total Walls Processed...(" & Trim(Str(NumberRevitProjectWalls)) & "/" & Trim(Str(MaxRevitWalls)) & ")"
+        sForm.lstActivity.Refresh()
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Records one floor from its analytical outline, as walls are recorded. Floors without an
+    ''' analytical model are skipped.
+    ''' </summary>
+    Private Function ExportOneFloor(ByVal floor As Floor) As Boolean
+        If floor Is Nothing Then Return False
+        Dim analyticalModel As AnalyticalModel = floor.GetAnalyticalModel
+        If analyticalModel Is Nothing Then Return False
+        XMLMainElementAdd("Floor", "4", 0, Nothing, Nothing)
+        NumberRevitProjectFloors += 1
+        Try
+            Dim outline As rvtPlaneArea = ExportOneAreaOutline(analyticalModel.GetCurves(AnalyticalCurveType.ActiveCurves))
+            With RevitProjectFloors(NumberRevitProjectFloors)
+                .GUIDS.RevitGUID = floor.UniqueId
+                .GUIDS.ETABSGUID = RetrieveETABSGUID(floor)
+                .ID = floor.Id.IntegerValue
+                .Name = floor.Name
+                .NumberPoints = outline.NumberPoints
+                .X = outline.Ptx
+                .PointY = outline.Pty
+                .PointZ = outline.Ptz
+                .NumberAreas = 1
+                ReDim .Areas(1)
+                .Areas(1) = outline
+                ExportOneHostSection(floor.FloorType, .Thickness, .Section)
+                .MatNo = .Section.MatNo
+            End With
+        Catch ex As Exception
+            AddWarning(ex.Message, floor.Id.IntegerValue, "export floor")
+            Return False
+        End Try
+        sForm.lstActivity.Items(6) = "  Total Floors Processed...(" & Trim(Str(NumberRevitProjectFloors)) & "/" & Trim(Str(MaxRevitFloors)) & ")"
+        sForm.lstActivity.Refresh()
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Openings have no table of their own. An opening in a wall (the rectangular wall opening
+    ''' category) becomes a four-point wall record with ID 9999, bottom edge first; any other
+    ''' opening becomes a floor record with ID 9998 from its boundary curves. Those are the IDs the
+    ''' version 3 readers take as openings (rvtWalls.isOpeningProp, rvtFloors.IsOpening). Each kind
+    ''' is written only when its host category is exported.
+    ''' </summary>
+    Private Function ExportOneOpening(ByVal opening As Opening) As Boolean
+        If opening Is Nothing Then Return False
+        Dim isWallOpening As Boolean = opening.Category IsNot Nothing AndAlso opening.Category.Id.IntegerValue = -2000997
+        If isWallOpening And Not ExportWalls Then Return False
+        If Not isWallOpening And Not ExportFloors Then Return False
+        XMLMainElementAdd("Opening", "8", 0, Nothing, Nothing)
+        Try
+            If isWallOpening Then
+                ' The rectangle's two corners span the opening diagonally.
+                Dim corners As IList(Of XYZ) = opening.BoundaryRect
+                Dim p1 As XYZ = corners(0)
+                Dim p2 As XYZ = corners(1)
+                NumberRevitProjectWalls += 1
+                With RevitProjectWalls(NumberRevitProjectWalls)
+                    .GUIDS.RevitGUID = opening.UniqueId
+                    .GUIDS.ETABSGUID = RetrieveOpeningETABSGuid(opening)
+                    .ID = 9999
+                    .IsOpening = 1
+                    .Name = opening.Name
+                    .NumberPoints = 4
+                    .X = New Double() {0, p1.X, p2.X, p2.X, p1.X}
+                    .PointY = New Double() {0, p1.Y, p2.Y, p2.Y, p1.Y}
+                    .PointZ = New Double() {0, p1.Z, p1.Z, p2.Z, p2.Z}
+                    .NumberAreas = 0
+                End With
+            Else
+                Dim boundary As New List(Of Curve)
+                For Each boundaryCurve As Curve In opening.BoundaryCurves
+                    boundary.Add(boundaryCurve)
+                Next
+                Dim outline As rvtPlaneArea = ExportOneAreaOutline(boundary)
+                NumberRevitProjectFloors += 1
+                With RevitProjectFloors(NumberRevitProjectFloors)
+                    .GUIDS.RevitGUID = opening.UniqueId
+                    .GUIDS.ETABSGUID = RetrieveOpeningETABSGuid(opening)
+                    .ID = 9998
+                    .Name = opening.Name
+                    .NumberPoints = outline.NumberPoints
+                    .X = outline.Ptx
+                    .PointY = outline.Pty
+                    .PointZ = outline.Ptz
+                    .NumberAreas = 1
+                    ReDim .Areas(1)
+                    .Areas(1) = outline
+                End With
+            End If
+        Catch ex As Exception
+            AddWarning(ex.Message, opening.Id.IntegerValue, "export opening")
+            Return False
+        End Try
+        If isWallOpening Then
+            sForm.lstActivity.Items(5) = "  Total Walls Processed...(" & Trim(Str(NumberRevitProjectWalls)) & "/" & Trim(Str(MaxRevitWalls)) & ")"
+        Else
+            sForm.lstActivity.Items(6) = "  Total Floors Processed...(" & Trim(Str(NumberRevitProjectFloors)) & "/" & Trim(Str(MaxRevitFloors)) & ")"
+        End If
+        sForm.lstActivity.Refresh()
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Turns the curves of an area into its outline: the first closed loop (ConnectAreaCurves),
+    ''' one point per curve where the loop enters it, 1-based. An arc is exported in the loop's
+    ''' direction and its number stored on the point that starts it (arcNo), as the readers take
+    ''' it; a straight side has arcNo 0.
+    ''' </summary>
+    Private Function ExportOneAreaOutline(ByVal curves As IList(Of Curve)) As rvtPlaneArea
+        Dim sides As List(Of CurveAndStartPoint) = ZenleLixXRevitGeom.ConnectAreaCurves(curves)(0)
+        Dim outline As New rvtPlaneArea
+        outline.NumberPoints = sides.Count
+        ReDim outline.Ptx(outline.NumberPoints)
+        ReDim outline.Pty(outline.NumberPoints)
+        ReDim outline.Ptz(outline.NumberPoints)
+        ReDim outline.arcNo(outline.NumberPoints)
+        For i As Integer = 1 To outline.NumberPoints
+            Dim side As CurveAndStartPoint = sides(i - 1)
+            outline.Ptx(i) = side.mstartPoint.X
+            outline.Pty(i) = side.mstartPoint.Y
+            outline.Ptz(i) = side.mstartPoint.Z
+            If TypeOf side.mCurve Is Arc Then
+                Dim sideArc As Arc = DirectCast(side.mCurve, Arc)
+                ' An arc walked from its far end is exported reversed, through a point on it.
+                If Not SameDBXYZs(sideArc.GetEndPoint(0), side.mstartPoint, 0.01) Then
+                    Dim arcPoints As IList(Of XYZ) = sideArc.Tessellate
+                    sideArc = Arc.Create(sideArc.GetEndPoint(1), sideArc.GetEndPoint(0), arcPoints(arcPoints.Count \ 2))
+                End If
+                outline.arcNo(i) = ExportOneArc(sideArc)
+            End If
+        Next
+        Return outline
+    End Function
+
+    ''' <summary>
+    ''' Fills a wall or floor section from its type: the type name, the layers of its compound
+    ''' structure, and the thickness and material of the thickest layer, which the import commands
+    ''' take as the structural layer (IsIdenticalWallTypeConstruction).
+    ''' </summary>
+    Private Sub ExportOneHostSection(ByVal hostType As HostObjAttributes, ByRef thickness As Double, ByRef section As rvtSection)
+        section.Name = hostType.Name
+        section.NumberParameters = 0
+        Dim layers As IList(Of CompoundStructureLayer) = hostType.GetCompoundStructure.GetLayers
+        section.NumberLayers = layers.Count
+        ReDim section.LayerThickness(layers.Count)
+        ReDim section.LayerMaterialID(layers.Count)
+        For i As Integer = 1 To layers.Count
+            section.LayerThickness(i) = layers(i - 1).Width
+            section.LayerMaterialID(i) = layers(i - 1).MaterialId.IntegerValue
+        Next
+        Dim thickest As Integer = RevitDBUtils.GetIndexOfThickestLayer(layers)
+        thickness = layers(thickest).Width
+        section.MatNo = ExportOneMaterialFromFloor(TryCast(pApplication.ActiveUIDocument.Document.GetElement(layers(thickest).MaterialId), Material))
+    End Sub
+
+    ''' <summary>
     ''' Each value is divided by 3.28084 (feet per metre), 4.44822162 (newtons per pound-force) and
     ''' 1000 (pounds per kip), about 14594 in all, so 14594 becomes 1.0. Forces, moments, line loads
     ''' and area loads all take the same factor. Values are overwritten in place, so this must run

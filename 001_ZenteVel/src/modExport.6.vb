@@ -318,4 +318,36 @@ Partial Module modExport
         End With
     End Sub
 
+    ''' <summary>
+    ''' The index of the loop enclosing the largest area, which is the outer boundary of an area
+    ''' load; arcs count through their tessellation. Of equal areas the first loop wins.
+    ''' </summary>
+    Friend Function IndexOfLargestAreaLoadLoop(ByVal loops As IList(Of CurveLoop)) As Integer
+        Dim largestIndex As Integer = 0
+        Dim largestArea As Double = -1.0
+        For i As Integer = 0 To loops.Count - 1
+            ' A loop's curves run end to start, so each gives its points but the last one.
+            Dim pts As New List(Of XYZ)
+            For Each aCurve As Curve In loops(i)
+                Dim curvePts As IList(Of XYZ) = aCurve.Tessellate()
+                For j As Integer = 0 To curvePts.Count - 2
+                    pts.Add(curvePts(j))
+                Next
+            Next
+            ' PolygonArea3D reads its arrays 1-based.
+            Dim x(pts.Count) As Double, y(pts.Count) As Double, z(pts.Count) As Double
+            For j As Integer = 1 To pts.Count
+                x(j) = pts(j - 1).X
+                y(j) = pts(j - 1).Y
+                z(j) = pts(j - 1).Z
+            Next
+            Dim area As Double = ZenleLixXRevitGeom.PolygonArea3D(pts.Count, x, y, z)
+            If area > largestArea Then
+                largestArea = area
+                largestIndex = i
+            End If
+        Next
+        Return largestIndex
+    End Function
+
 End Module

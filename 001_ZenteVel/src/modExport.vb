@@ -203,7 +203,7 @@ Partial Module modExport
                 ElseIf TypeOf documentElement Is Grid Then
                     If ExportGrids Then
                         'Get One Revit Grid and put into our XML file
-                        ExortOneGrid(TryCast(documentElement, Grid))
+                        ExportOneGrid(TryCast(documentElement, Grid))
                     End If
                 ElseIf TypeOf documentElement Is Floor Then
                     If ExportFloors Then
@@ -263,9 +263,11 @@ Partial Module modExport
                         ExportOnePointLoad(TryCast(documentElement, PointLoad))
                     End If
                 End If
+                ' Messages are pumped every 25th element, so a click on Cancel reaches the check
+                ' at the top of the loop.
+                If (counter Mod 25 = 0) Then System.Windows.Forms.Application.DoEvents()
             Next
 
-            If (counter Mod 25 = 0) Then System.Windows.Forms.Application.DoEvents()
             sForm.lstActivity.Items.Add("Done...Press 'OK' to continue.")
 
         Catch ex As Exception

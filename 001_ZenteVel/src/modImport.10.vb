@@ -73,6 +73,7 @@ Partial Module modImport
                     slantedCol = True
                     Dim lc As LocationCurve = TryCast(newColumn.Location, LocationCurve)
                     Dim slantedCurve = CreateRevitSlantedColumnCurve(AutoDeskModel.RevitLines(firstIdx), AutoDeskModel.RevitLines(lastIdx))
+                    lc.Curve = slantedCurve
                 End If
             End If
 
@@ -294,7 +295,7 @@ Partial Module modImport
             ' When no project type is mapped, the family is loaded first and the type is then
             ' looked up by family and type name.
             If LoadFamilyNameForColumn(pair.fName, pair.tName) Then
-                nextType = FindIfSectionExistsInProject(pair.fName, pair.tName, 3)
+                nextType = FindIfSectionExistsInProject(pair.fName, pair.tName, 1)
                 If nextType IsNot Nothing Then
                     col.Symbol = nextType
                     LogChange("Changed Column section", col.Id, "from " & thisFamilyTypeName & " to " & ZENLELIXSectionName)

@@ -382,8 +382,9 @@ Partial Module modImport
 
             If ZENLELIXFloor.Thickness <= 0 Then Exit Sub
 
-            ' Only file version 3 passes True to Section, while walls always pass True.
-            prevailingEtabsVersion = (EXRFileVersionNumber = 3)
+            ' True for every file version (3 to 5), as for walls: the cross-reference is keyed by
+            ' the section's first parameter when the file gives one (FillETABSSectionNameFloor).
+            prevailingEtabsVersion = (EXRFileVersionNumber >= 3)
 
             wantedSectionName = ZENLELIXFloor.Section(prevailingEtabsVersion)
 
@@ -505,7 +506,7 @@ Partial Module modImport
 
             If isMember Then
                 Try
-                    WallCreatedId = AddOneZENLELIXWall(AutoDeskModel, AutoDeskModel.RevitWalls(zenlelixWallIndex),
+                    WallCreatedId = AddOneCSIWall(AutoDeskModel, AutoDeskModel.RevitWalls(zenlelixWallIndex),
                                 AutoDeskModel.RevitArcs, zenlelixWallIndex)
                     replacingWallMsg = ""
                     If wallsToReplaceIds.ContainsKey(zenlelixWallIndex) Then replacingWallMsg = "to replace " & wallsToReplaceIds.Item(zenlelixWallIndex).ToString
@@ -574,7 +575,7 @@ Partial Module modImport
                 isMember = If(EXRFileVersionNumber < 5, AutoDeskModel.RevitWalls(Index).ID < 0,
                               Not etabsWallOpeningsInRevit.ContainsKey(Index))
                 If isMember Then
-                    AWallOpeningAdded = AddOneZENLELIXWallOpening(AutoDeskModel.RevitWalls(Index),
+                    AWallOpeningAdded = AddOneCSIWallOpening(AutoDeskModel.RevitWalls(Index),
                                                              Index, AutoDeskModel.NumberRevitWalls, etabsWallsInRevit, xAttachProf_X_Z_Limits)
 
                     If AWallOpeningAdded <> ElementId.InvalidElementId Then

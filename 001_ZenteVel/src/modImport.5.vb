@@ -34,7 +34,7 @@ Partial Module modImport
             With AutoDeskModel.RevitFloors(FloorNumber)
                 ' Limits are computed for every floor, including non-openings and outlines with 2
                 ' or fewer points.
-                AutoDeskLimits(FloorNumber) = ZenleLixXRevitGeom.FillLimit(.NumberPoints, .X, .y, .z)
+                AutoDeskLimits(FloorNumber) = ZenleLixXRevitGeom.FillLimit(.NumberPoints, .X, .PointY, .PointZ)
             End With
         Next FloorNumber
 
@@ -465,7 +465,7 @@ Partial Module modImport
             Dim aLoad As AreaLoad = Nothing
 
             Dim zVal As Double = ZENLELIXAreaLoad.LoadZ
-            Dim isHorizontalShell As Boolean = Math.Abs(ZENLELIXAreaLoad.RefPointZ(1)) - 1 < 0.01
+            Dim isHorizontalShell As Boolean = Math.Abs(Math.Abs(ZENLELIXAreaLoad.RefPointZ(1)) - 1) < 0.01
             Dim IsPositiveDirection As Boolean = True
             ' A reference z within 0.01 of -1 reverses the z load. For example, -0.995 gives
             ' |-0.995 + 1| = 0.005, which is 0.01 or less, so zVal is negated.

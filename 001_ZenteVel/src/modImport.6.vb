@@ -206,7 +206,7 @@ Partial Module modImport
                     If Expression1.Count > 2 Then
                         For j = 1 To Expression1.Count - 1
                             allMeshedNewObjects(Expression1(j)) = True
-                            Dim newWall As ElementId = modImportNew.AddOneZENLELIXWall(AutoDeskModel, AutoDeskModel.RevitWalls(Expression1(j)), Nothing, Expression1(j))
+                            Dim newWall As ElementId = modImportNew.AddOneCSIWall(AutoDeskModel, AutoDeskModel.RevitWalls(Expression1(j)), Nothing, Expression1(j))
                             If newWall <> ElementId.InvalidElementId Then
                                 iCounter = iCounter + 1
                                 totalNewMembers = totalNewMembers + 1

@@ -7,6 +7,37 @@ Imports Autodesk.Revit.DB
 
 Partial Module modImport
 
+    ''' <summary>
+    ''' The line types, as rvtLines.LineType gives them.
+    ''' </summary>
+    Friend Enum eFRAME
+        Column = 1
+        Beam = 2
+        Brace = 3
+    End Enum
+    Friend Const zenlelixColumn As Integer = eFRAME.Column
+    Friend Const zenlelixBeam As Integer = eFRAME.Beam
+    Friend Const zenlelixBrace As Integer = eFRAME.Brace
+
+    ''' <summary>
+    ''' The load options LoadFamilySymbol gets: a family already in the project goes on loading
+    ''' (so the wanted type is added), and the project's parameter values are kept.
+    ''' </summary>
+    Friend Class continueloadingfamilyclass
+        Implements DB.IFamilyLoadOptions
+
+        Public Function OnFamilyFound(familyInUse As Boolean, ByRef overwriteParameterValues As Boolean) As Boolean Implements DB.IFamilyLoadOptions.OnFamilyFound
+            overwriteParameterValues = False
+            Return True
+        End Function
+
+        Public Function OnSharedFamilyFound(sharedFamily As DB.Family, familyInUse As Boolean, ByRef source As DB.FamilySource, ByRef overwriteParameterValues As Boolean) As Boolean Implements DB.IFamilyLoadOptions.OnSharedFamilyFound
+            source = DB.FamilySource.Project
+            overwriteParameterValues = False
+            Return True
+        End Function
+    End Class
+
 #Region "Framing Members"
 
     ''' <summary>

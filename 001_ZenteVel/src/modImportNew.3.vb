@@ -1,11 +1,8 @@
 Imports Autodesk.Revit.DB
 Imports Autodesk.Revit.UI
-Imports ZenteVel.CydeRenGeom
+Imports ZenteVel.ZenleLixXRevitGeom
 Imports System.Math
 Partial Module modImportNew
-
-    Friend CSIFloorSectionXRefrence As SortedDictionary(Of String, String)
-    Friend CSIWallSectionXRefrence As SortedDictionary(Of String, String)
 
     Friend Function UpdateCompoundStructureLayers(ByVal RevitFloorSymbol As HostObjAttributes, ByVal Thickness As Double, ByVal matName As String, ByVal composite As Boolean, ByVal deckParameters() As rvtParameter, ByVal logIt As Boolean) As Boolean
         Try
@@ -196,13 +193,13 @@ Partial Module modImportNew
         Dim ETABSSectionList() As rvtSection = Nothing
         FillETABSSectionNameFloor(AutodeskModel, TotSectionName, ETABSSectionNameList, ETABSSectionList, MatNames, Thicknesses)
         ' Case-insensitive, so section names differing only in case share one entry.
-        CSIFloorSectionXRefrence = New SortedDictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        ZENLELIXFloorSectionXRefrence = New SortedDictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Dim i As Integer
         For i = 1 To TotSectionName
             Dim sectionName As String = ETABSSectionNameList(i)
 
             Try
-                CSIFloorSectionXRefrence(sectionName) = sectionName
+                ZENLELIXFloorSectionXRefrence(sectionName) = sectionName
                 'find the revit family for this csi section name
                 If Thicknesses(i) > 0.0 And AvailableFloorTypes.ContainsKey(sectionName) Then
                     UpdateOneFloorSection(AvailableFloorTypes(sectionName), ETABSSectionList(i), MatNames(i), Thicknesses(i), logIt)
@@ -404,11 +401,11 @@ Floor20:
             Dim MatNames() As String = Nothing
             Dim Thicknesses() As Double = Nothing
             FillETABSSectionNameWalls(AutoDeskModel, TotSectionName, ETABSSectionNameList, ETABSSectionList, MatNames, Thicknesses)
-            CSIWallSectionXRefrence = New SortedDictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+            ZENLELIXWallSectionXRefrence = New SortedDictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
             Dim i As Integer
             For i = 1 To TotSectionName
                 Dim sectionName = ETABSSectionNameList(i)
-                CSIWallSectionXRefrence(sectionName) = ETABSSectionNameList(i)
+                ZENLELIXWallSectionXRefrence(sectionName) = ETABSSectionNameList(i)
                 'find the revit family for this csi section name
                 Dim rvtMaterialName = MatNames(i)
                 ' Walls are updated only with a positive thickness, a material name and a wall

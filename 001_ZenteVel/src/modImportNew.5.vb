@@ -305,9 +305,9 @@ Partial Module modImportNew
 #Region "import Revit families"
 
     ''' <summary>
-    ''' StatusForm, defaultColumnType, defaultFramingType and the Selected*Types dictionaries must
-    ''' be set before this call. The column, beam and brace dictionaries must not be Nothing;
-    ''' precast slab sections are optional.
+    ''' StatusForm and the Selected*Types dictionaries must be set before this call; the default
+    ''' types are Nothing when the model has no frames, which ImportInitialize allows. The column,
+    ''' beam and brace dictionaries must not be Nothing; precast slab sections are optional.
     ''' </summary>
     Friend Sub ImportAddZENLELIXSections(ByVal ZENLELIXColumnSections As SortedDictionary(Of String, rvtSection), ByVal ZENLELIXBeamSections As SortedDictionary(Of String, rvtSection), ByVal ZENLELIXBraceSections As SortedDictionary(Of String, rvtSection), ByVal ZENLELIXPrecastSlabSections As SortedDictionary(Of String, rvtSection))
 
@@ -315,16 +315,16 @@ Partial Module modImportNew
         Dim counter As Integer = 0
         ' The progress total counts column, beam and brace sections only.
         Dim numberSections As Integer = ZENLELIXColumnSections.Count + ZENLELIXBeamSections.Count + ZENLELIXBraceSections.Count
-        ImportAddZENLELIXSections(ZENLELIXColumnSections, SelectedColumnTypes, 1, counter, numberSections, defaultColumnType.Name)
+        ImportAddZENLELIXSections(ZENLELIXColumnSections, SelectedColumnTypes, 1, counter, numberSections, defaultColumnType?.Name)
         ' Captured right after the column pass, so it includes column types loaded or created
         ' there. The framing list is captured only after the beam, brace and precast slab passes.
         ProjectColumnFamilyTypes = GetProjectSectionTypes(BuiltInCategory.OST_StructuralColumns)
-        ImportAddZENLELIXSections(ZENLELIXBeamSections, SelectedBeamTypes, 2, counter, numberSections, defaultFramingType.Name)
-        ImportAddZENLELIXSections(ZENLELIXBraceSections, SelectedBraceTypes, 3, counter, numberSections, defaultFramingType.Name)
+        ImportAddZENLELIXSections(ZENLELIXBeamSections, SelectedBeamTypes, 2, counter, numberSections, defaultFramingType?.Name)
+        ImportAddZENLELIXSections(ZENLELIXBraceSections, SelectedBraceTypes, 3, counter, numberSections, defaultFramingType?.Name)
         If ZENLELIXPrecastSlabSections IsNot Nothing Then
             ' Precast slab sections use line type 2, so they are looked up in the framing category
             ' like beams.
-            ImportAddZENLELIXSections(ZENLELIXPrecastSlabSections, SelectedPrecastSlabBeamTypes, 2, counter, numberSections, defaultFramingType.Name)
+            ImportAddZENLELIXSections(ZENLELIXPrecastSlabSections, SelectedPrecastSlabBeamTypes, 2, counter, numberSections, defaultFramingType?.Name)
         End If
         ProjectFramingFamilyTypes = GetProjectSectionTypes(BuiltInCategory.OST_StructuralFraming)
     End Sub

@@ -61,7 +61,7 @@ Partial Module modImportNew
             StatusForm.Refresh()
 
             'translate one csi load case structure into a revit load case
-            AddOneCSILoadCase(CSILoadCases(i))
+            AddOneZENLELIXLoadCase(CSILoadCases(i))
         Next i
 
     End Sub
@@ -199,7 +199,7 @@ Partial Module modImportNew
         For i = 1 To NumberAreaLoads
             ' Only created loads are counted, so the label can stop short of NumberAreaLoads when
             ' some loads are skipped.
-            If AddOneCSIAreaLoad(CSIAreaLoads(i), csiarcs) <> Autodesk.Revit.DB.ElementId.InvalidElementId Then
+            If AddOneZENLELIXAreaLoad(CSIAreaLoads(i), csiarcs) <> Autodesk.Revit.DB.ElementId.InvalidElementId Then
                 NumCreated = NumCreated + 1
                 StatusForm.lbl.Text = "Adding Area Load...(" & _
                        Trim(Str(NumCreated)) & "/" & Trim(Str(NumberAreaLoads)) & ")"
@@ -456,7 +456,7 @@ Partial Module modImportNew
         new_base_line_end = CSIWall.rectangularWallEndPoint
         ' Line.CreateBound throws for points closer than the shortest curve Revit allows.
         ' Returning Nothing for coincident ends makes the caller skip the wall instead.
-        If CSiXRevitGeom.SameDBXYZs(new_base_line_start, new_base_line_end, 0.01) Then
+        If ZenleLixXRevitGeom.SameDBXYZs(new_base_line_start, new_base_line_end, 0.01) Then
             Return Nothing
         End If
 
@@ -521,7 +521,7 @@ Partial Module modImportNew
             start_point = New XYZ(CSIWall.X(l), CSIWall.PointY(l), CSIWall.PointZ(l))
             end_point = New XYZ(CSIWall.X(m), CSIWall.PointY(m), CSIWall.PointZ(m))
             ' Sides shorter than 0.01 are dropped rather than passed to Line.CreateBound.
-            If Not CSiXRevitGeom.SameDBXYZs(start_point, end_point, 0.01) Then
+            If Not ZenleLixXRevitGeom.SameDBXYZs(start_point, end_point, 0.01) Then
                 line_segment = Line.CreateBound(start_point, end_point)
                 line_element.Add(line_segment)
             End If
@@ -676,7 +676,7 @@ Partial Module modImportNew
         ' start at 1. Limits are filled for every entry, openings included, so the array passed to
         ' FindOpeningParentArea covers both.
         For i = 1 To NumberRevitWalls
-            WallLimits(i) = CSiXRevitGeom.FillLimit(CSIWalls(i).NumberPoints, CSIWalls(i).X, CSIWalls(i).PointY, CSIWalls(i).PointZ)
+            WallLimits(i) = ZenleLixXRevitGeom.FillLimit(CSIWalls(i).NumberPoints, CSIWalls(i).X, CSIWalls(i).PointY, CSIWalls(i).PointZ)
 
             'This is an Opening;, so don't create anything new 
             If CSIWalls(i).isOpeningProp Then

@@ -15,8 +15,8 @@ Partial Module modImportNew
     Friend Function ImportAddZENLELIXFloor(AutodeskModel As S_AutoDeskModel, _
                                       NumberRevitFloors As Integer, ZENLELIXFloors() As rvtFloors, zenlelixArcs() As rvtArcs) As SortedDictionary(Of Integer, ElementId)
 
-        ' Check predefined floor types
-        If DefaultSlabFloorType Is Nothing OrElse DefaultDeckFloorType Is Nothing Then Return Nothing
+        ' Check predefined floor types; each floor checks again for the one it needs
+        If DefaultSlabFloorType Is Nothing AndAlso DefaultDeckFloorType Is Nothing Then Return Nothing
 
         Dim i As Integer, count As Integer, addedCount As Integer
         Dim j As Integer
@@ -25,7 +25,7 @@ Partial Module modImportNew
         For i = 1 To NumberRevitFloors
             If Not ZENLELIXFloors(i).IsOpening Then count += 1
         Next i
-        ' The result is Nothing only when the default floor types are missing. Otherwise it is a
+        ' The result is Nothing only when both default floor types are missing. Otherwise it is a
         ' dictionary, possibly empty, keyed by the 1-based area index.
         ImportAddZENLELIXFloor = New SortedDictionary(Of Integer, ElementId)
         XMLMainElementAdd("Add-New-Floor", "8", 0, Nothing, Nothing)
@@ -248,9 +248,9 @@ Partial Module modImportNew
             layer = layers(i)
             If layer.Function = MaterialFunctionAssignment.StructuralDeck AndAlso _
                layer.DeckProfileId <> ElementId.InvalidElementId Then
-                ' A deck layer whose embedding type is NotDefined does not count as a deck.
+                ' A deck layer whose embedding type is Invalid does not count as a deck.
                 Select Case layer.DeckEmbeddingType
-                    Case DeckEmbeddingType.NotDefined
+                    Case StructDeckEmbeddingType.Invalid
                     Case Else : Return i
                 End Select
             End If

@@ -5,7 +5,7 @@ Imports Autodesk.Revit.DB.Structure
 Imports CSiAPIv1
 Imports REX.ContentGenerator.CrossBuiltins
 Imports System.IO
-Imports CSiXRevitGeom
+Imports ZenteVel.ZenleLixXRevitGeom
 Imports Autodesk.Revit.UI
 
 Partial Module modImportNew
@@ -371,13 +371,13 @@ Partial Module modImportNew
                         ' Nothing means no column is placed for this line. A placed column is
                         ' keyed by ln even when GetPhysicalColumn returns several connected lines.
                         If (linesConnected Is Nothing) Then Continue For
-                        Dim rID As ElementId = AddOneCSIFrameObject(AutodeskModel, linesConnected, angDeg, ecc)
+                        Dim rID As ElementId = AddOneZENLELIXFrameObject(AutodeskModel, linesConnected, angDeg, ecc)
                         frameLines(ln) = rID
 
                     Case eFRAME.Beam, eFRAME.Brace
                         Dim linesconnected As New List(Of Integer)
                         linesconnected.Add(ln)
-                        Dim rID As ElementId = AddOneCSIFrameObject(AutodeskModel, linesconnected, 0.0, 0.0)
+                        Dim rID As ElementId = AddOneZENLELIXFrameObject(AutodeskModel, linesconnected, 0.0, 0.0)
                         frameLines(ln) = rID
                         If AutodeskModel.RevitLines(ln).LineType = eFRAME.Brace Then
                             braceLines.Add(rID)

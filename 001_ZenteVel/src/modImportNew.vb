@@ -90,6 +90,8 @@ Partial Module modImportNew
         RevitDBUtils.GetProjectFloorTypes()
         RevitDBUtils.GetProjectWallTypes()
         SetRequiredParametricFamilyNames(AutodeskModel)
+        ' A default type found in an earlier project must not stand in for one of this project.
+        defaultColumnType = Nothing : defaultFramingType = Nothing
         RevitDBUtils.GetColumnFamilyNamesInLibrary()
         AvailableColumnTypes = GetAllFamilyNamesAndTypes(BuiltInCategory.OST_StructuralColumns, ParametricColumnFamilyNamesInUse, defaultColumnType)
         ' Both operands are evaluated because this is the non-short-circuit And. That does no harm

@@ -28,6 +28,18 @@ Partial Module modLMInterface
     ''' GetFeatureInfo.
     ''' </summary>
     Friend Const VLS_NO_EXPIRATION = -1 'from enduser.h
+    ''' <summary>
+    ''' Results of CheckOnLicense, kept in LMLicense.ErrorNum beside the codes LicenseManager and
+    ''' GetFeatureInfo set (4, 10, 60, 70, 90, 100): no feature in the licence, a clock set back, no key.
+    ''' </summary>
+    Friend Const ERR_FEATURE_NOT_FOUND As Integer = 4
+    Friend Const TIME_CHANGED As Integer = 30
+    Friend Const KEY_NOT_FOUND As Integer = 40
+    ''' <summary>
+    ''' The licence type that needs no locking: a normal (non-trial, non-commuter) licence, the
+    ''' LMLicense.TypeOfLicense code NormalLicense.
+    ''' </summary>
+    Friend Const LM_USER_LICENSE_PERPET As Integer = NormalLicense
 #End Region
 
 #Region "VARIABLES"
@@ -241,7 +253,7 @@ ErrHandler:
         ' Deletes the log left by an earlier run before this checkout begins.
         OpenSentinelLMLogFile()
         ' Timer is seconds since midnight.
-        LMLicense.StartTime = CInt(Timer) 'Start the timer
+        LMLicense.StartTime = CInt(Microsoft.VisualBasic.DateAndTime.Timer) 'Start the timer
         LMLicense.LMError = False
         LMLicense.ErrorNum = 0
 
@@ -278,6 +290,9 @@ ErrHandlerRMSCoredll:
         VLS_OFF = 0
         VLS_ON = 1
         LMHandle = 0              'initialize to no handle
+        ' A DLL load failure exits SentinelLM before its own reset, so an earlier run's error is cleared here.
+        LMLicense.ErrorNum = 0
+        LMLicense.LMError = False
 
         LMLicense.ShowMessage = True
 

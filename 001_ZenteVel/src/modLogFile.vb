@@ -118,7 +118,7 @@ Module modLogFile
             End Try
         Loop Until ok Or i > 4
 
-        LogFileOpened = True
+        LogFileOpened = ok
         Return aLogFileWriter
 
     End Function

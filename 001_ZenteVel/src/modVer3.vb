@@ -660,6 +660,33 @@ Module modVer3
     End Function
 
     ''' <summary>
+    ''' SaveAutoDeskModel into the named file, opened for writing as the exports do. Visual Basic
+    ''' file numbers belong to the assembly that opened the file, so the file is opened here.
+    ''' </summary>
+    Friend Sub SaveAutoDeskModelFile(ByRef AutoDeskModel As S_AutoDeskModel, ByVal fileName As String)
+        Dim fn As Integer = FreeFile()
+        FileOpen(fn, fileName, OpenMode.Binary, OpenAccess.ReadWrite, OpenShare.LockWrite)
+        Try
+            SaveAutoDeskModel(AutoDeskModel, fn)
+        Finally
+            FileClose(fn)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' OpenAutoDeskModel from the named file, which is closed again whatever the outcome.
+    ''' </summary>
+    Friend Function OpenAutoDeskModelFile(ByRef AutoDeskModel As S_AutoDeskModel, ByVal fileName As String) As Boolean
+        Dim fn As Integer = FreeFile()
+        FileOpen(fn, fileName, OpenMode.Binary, OpenAccess.Read)
+        Try
+            Return OpenAutoDeskModel(AutoDeskModel, fn)
+        Finally
+            FileClose(fn)
+        End Try
+    End Function
+
+    ''' <summary>
     ''' Union of every GUID that replaced a meshed object, across all originals; duplicates
     ''' collapse.
     ''' </summary>
@@ -2902,11 +2929,13 @@ Module modVer3
         End Property
 
         ''' <summary>
-        ''' Angles are measured from the start point, so the end angle is the included angle.
+        ''' Angles are measured from the start point, so the end angle is the included angle, taken
+        ''' in 0..2π so that an arc over 180° keeps its sweep.
         ''' </summary>
         Private ReadOnly Property IncludedAngle() As Double
             Get
                 Dim endAng As Double = EndAngle
+                If endAng < 0 Then endAng += 2 * Math.PI
                 Return endAng
             End Get
         End Property
@@ -2950,12 +2979,13 @@ Module modVer3
         Friend ReadOnly Property GetParametricDimensions() As SortedDictionary(Of String, Double)
             Get
 
-                GetParametricDimensions = New SortedDictionary(Of String, Double)(StringComparer.OrdinalIgnoreCase)
+                Dim dimensions As New SortedDictionary(Of String, Double)(StringComparer.OrdinalIgnoreCase)
 
                 For i = 1 To NumberParameters
                     If String.IsNullOrEmpty(Parameters(i).Name) Then Continue For
-                    GetParametricDimensions(Parameters(i).Name) = Parameters(i).DValue
+                    dimensions(Parameters(i).Name) = Parameters(i).DValue
                 Next
+                Return dimensions
 
             End Get
         End Property

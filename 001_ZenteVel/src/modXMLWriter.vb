@@ -266,28 +266,12 @@ Module modXMLWriter
     End Function
 
     ''' <summary>
-    ''' Only &amp;, ", &lt; and &gt; are replaced; every other character is copied unchanged.
+    ''' The text unchanged (Nothing gives ""): the XmlTextWriter escapes &amp;, &lt; and &gt; itself,
+    ''' so replacing them here would escape them twice.
     ''' </summary>
     Private Function GetXMLFriendlyText(ByVal inText As String) As String
 
-        Dim S1 As String 'Current string to be analyzed a character at the time
-        GetXMLFriendlyText = ""
-
-        For i As Integer = 1 To Len(inText)
-            S1 = Mid(inText, i, 1)
-            Select Case S1
-                Case "&"
-                    GetXMLFriendlyText = GetXMLFriendlyText & "&amp;"
-                Case """"
-                    GetXMLFriendlyText = GetXMLFriendlyText & "&quote;"
-                Case "<"
-                    GetXMLFriendlyText = GetXMLFriendlyText & "&lt;"
-                Case ">"
-                    GetXMLFriendlyText = GetXMLFriendlyText & "&gt;"
-                Case Else
-                    GetXMLFriendlyText = GetXMLFriendlyText & S1
-            End Select
-        Next
+        GetXMLFriendlyText = If(inText, "")
 
     End Function
 
