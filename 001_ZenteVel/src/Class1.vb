@@ -464,10 +464,9 @@ Partial Public Class PlaceholderCommand
                 AddWarning("", 0, "Unable to define the shared parameters in '" & RevitDBUtils.SharedParametersFileName & "'")
             End If
 
-            ' A file written for selected objects updates the elements selected now, as the update
-            ' export starts from the selection; with nothing selected the whole project is searched.
-            DoRevitSelectedItemsOnly = s_Model.SelectedObjectOnly <> 0 AndAlso
-                commandData.Application.ActiveUIDocument.Selection.GetElementIds().Count > 0
+            ' A file written for selected objects holds only those, so it is matched against the
+            ' elements selected now; what lies outside the selection is not taken as erased.
+            DoRevitSelectedItemsOnly = s_Model.SelectedObjectOnly <> 0
 
             '*  Project levels, materials, types, families and loads the update works from
             '*************************************************

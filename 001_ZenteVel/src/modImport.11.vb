@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports Autodesk.Revit.DB
-Imports Autodesk.Revit.DB.Structure
 Imports System.Collections.Generic
 
 Partial Module modImport

@@ -7,8 +7,8 @@ Imports Autodesk.Revit.UI
 ''' <summary>
 ''' The update import (PlaceholderCommand) from behind the licence check: a small project is
 ''' exported as the export commands do after their dialogs, the model read back is changed and
-''' written as an .exr, and the update runs the routines Execute runs after the check, with the
-''' choices of frmUpdate set as its OK sets them and the status form not shown.
+''' written as an .exr, and the update runs the routines Execute runs after the check: frmUpdate
+''' is shown modeless and answered with OK, the status form is made but not shown.
 ''' </summary>
 Public Class ImportUpdateTests
     Implements IDisposable
@@ -20,6 +20,9 @@ Public Class ImportUpdateTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        ' Module state the other test classes start from.
+        DoRevitSelectedItemsOnly = False
+        FormCancelled = False
         Try
             Directory.Delete(m_dir, True)
         Catch
@@ -213,6 +216,8 @@ Public Class ImportUpdateTests
         FormCancelled = False
         Dim m As S_AutoDeskModel = ReadExr(exr)
         OpenLog("Update")
+        RevitDBUtils.SharedParametersFileName = Path.Combine(m_dir, "Shared Parameters.txt")
+        Assert.True(RevitDBUtils.CreateSharedparameterFile())
         DoRevitSelectedItemsOnly = m.SelectedObjectOnly <> 0
         Assert.True(ImportInitialize(m))
         ImportAddZENLELIXMaterial(m, False)

@@ -56,9 +56,10 @@ namespace Autodesk.Revit.DB
         public Location Location { get; internal set; }
         public bool Pinned { get; set; }
 
-        /// <summary>The built-in parameter, created on first use.</summary>
+        /// <summary>The built-in parameter, created on first use; none for INVALID.</summary>
         public Parameter Parameter(BuiltInParameter parameterId)
         {
+            if (parameterId == BuiltInParameter.INVALID) return null;
             if (!m_builtIn.TryGetValue(parameterId, out var p))
             {
                 p = new Parameter(this, new InternalDefinition(parameterId));
