@@ -1053,7 +1053,7 @@ Partial Public Class clsZENLELIXNewModel
                 Return Result.Cancelled
             End If
 
-            '*  Read the model; OpenAutoDeskModel has already told the user why a version is refused
+            '*  Read the model; OpenAutoDeskModel itself tells the user why it refuses an old or new version
             '*
             '*************************************************
             bReturn = OpenAutoDeskModelFile(s_Model, sEXRFileName)
