@@ -112,6 +112,25 @@ namespace EMSApi.Tests
             }), result);
         }
 
+        private static string JsonCall<T>()
+        {
+            return Configured.Outcome(() => new EMSWrapper<T>().getActivationByIdV11(new EMSToken(SessionId), 7));
+        }
+
+        private static void JsonCallJob()
+        {
+            Configured.OutputForm(typeof(EMSWrapperTests), "JsonCall");
+        }
+
+        [Theory]
+        [InlineData(typeof(DataSet))]
+        [InlineData(typeof(XmlDocument))]
+        public void JsonCallsRaiseTheServicesRefusal(Type form)
+        {
+            string result = Configured.Run(JsonCallJob, form.AssemblyQualifiedName, Configured.Http(standIn.Port));
+            Assert.Equal(Refused("getActivationById.json"), result);
+        }
+
         // ---- job 3: dateFormat ----
 
         [Fact]

@@ -7,13 +7,18 @@ namespace com.quaderel.api
 {
     /// <summary>
     /// Converts service replies into T, choosing the path by the upper-cased simple name of T
-    /// rather than by type identity, as its twin JsonFormatClass does.
+    /// rather than by type identity, as its twin JsonFormatClass does; a JSON reply is handed to
+    /// that twin.
     /// </summary>
     internal class XMLFormatClass<T>
     {
         #region formatting data sent from i-Site
         public T formatResponse(System.Net.WebResponse httpResponse)
         {
+            if (httpResponse.ContentType != null && httpResponse.ContentType.ToLower().Contains("json"))
+            {
+                return new JsonFormatClass<T>().formatResponse(httpResponse);
+            }
             Type t = typeof(T);
             string typeName = t.Name.ToUpper();
             if (typeName.Equals("STRING"))
