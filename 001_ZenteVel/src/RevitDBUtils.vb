@@ -609,8 +609,8 @@ Module RevitDBUtils
 
     Private Sub AddFamilyFileNamesToDictionary(ByVal aLibraryDir As String, ByVal familyFilenames As SortedDictionary(Of String, String))
         ' The depth counter is Static, so every call shares one value, including the top-level
-        ' calls from both library scans. It goes back to its starting value when each
-        ' recursion ends, even by an exception. A folder reached at depth 10 is skipped, so files are read from the
+        ' calls from both library scans. It goes back to its starting value only when each
+        ' recursion completes. A folder reached at depth 10 is skipped, so files are read from the
         ' start folder and at most nine levels below it.
         Static nDepth As Integer = 0
 
@@ -647,15 +647,11 @@ Module RevitDBUtils
         nDepth = nDepth + 1
         Dim subDirectories() As String
         Dim subDirectory As String
-        ' Finally restores the depth when a sub-folder scan throws, so later scans start from 0.
-        Try
-            subDirectories = Directory.GetDirectories(aLibraryDir)
-            For Each subDirectory In subDirectories
-                AddFamilyFileNamesToDictionary(subDirectory, familyFilenames)
-            Next
-        Finally
-            nDepth = nDepth - 1
-        End Try
+        subDirectories = Directory.GetDirectories(aLibraryDir)
+        For Each subDirectory In subDirectories
+            AddFamilyFileNamesToDictionary(subDirectory, familyFilenames)
+        Next
+        nDepth = nDepth - 1
 
     End Sub
 
