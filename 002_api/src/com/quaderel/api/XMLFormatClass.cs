@@ -15,7 +15,7 @@ namespace com.quaderel.api
         #region formatting data sent from i-Site
         public T formatResponse(System.Net.WebResponse httpResponse)
         {
-            if (httpResponse.ContentType != null && httpResponse.ContentType.ToLower().Contains("json"))
+            if (httpResponse.ContentType.ToUpper().Contains("JSON"))
             {
                 return new JsonFormatClass<T>().formatResponse(httpResponse);
             }
