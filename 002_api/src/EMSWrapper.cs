@@ -14,7 +14,7 @@ using com.quaderel.api;
 public class EMSWrapper<T>
 {
     /// <summary>
-    ///  The constructor validates whether the Generic Type (T) used by user is one of string,Dataset and XmlDocument only.
+    ///  The constructor validates whether the Generic Type (T) used by user is one of Dictionary, string,Dataset and XmlDocument only.
     /// </summary>
     public EMSWrapper()
     {

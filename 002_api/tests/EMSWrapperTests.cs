@@ -123,6 +123,7 @@ namespace EMSApi.Tests
         }
 
         [Theory]
+        [InlineData(typeof(Dictionary<string, object>))]
         [InlineData(typeof(DataSet))]
         [InlineData(typeof(XmlDocument))]
         public void JsonCallsRaiseTheServicesRefusal(Type form)
@@ -146,7 +147,7 @@ namespace EMSApi.Tests
         [Fact]
         public void UnsupportedTypeIsRejectedWhenTheWrapperIsCreated()
         {
-            Exception ex = Assert.Throws<Exception>(() => new EMSWrapper<Dictionary<string, object>>());
+            Exception ex = Assert.Throws<Exception>(() => new EMSWrapper<int>());
             Assert.StartsWith("Invalid type for Class EMSWrapper.", ex.Message);
         }
 

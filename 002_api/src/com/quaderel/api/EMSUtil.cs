@@ -19,9 +19,9 @@ namespace com.quaderel.api
         public static void checkForEMSWrapperType(Type EMSWrapperType)
         {
             string typeName = EMSWrapperType.Name.ToUpper();
-            // Dictionary types are named in the message but not accepted here, because their type
-            // name never equals any of these three.
-            if (typeName.Equals("STRING") || typeName.Equals("DATASET") || typeName.Equals("XMLDOCUMENT"))
+            // Dictionary types are matched by containment, because their generic type name carries
+            // an arity suffix and never equals a plain name.
+            if (typeName.IndexOf("DICTIONARY") > -1 || typeName.Equals("STRING") || typeName.Equals("DATASET") || typeName.Equals("XMLDOCUMENT"))
             {
                 return;
             }
