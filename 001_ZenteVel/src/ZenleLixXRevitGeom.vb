@@ -365,7 +365,7 @@ Module ZenleLixXRevitGeom
 
          Return False
 
-      Catch err As Exception  'Issue#614
+      Catch err As Exception
          Return False
       End Try
    End Function

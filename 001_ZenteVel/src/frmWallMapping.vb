@@ -54,7 +54,6 @@ Public Class frmWallMapping
 
             dgv.Rows.Add(ETABS_WallSection, Revit_WallSection)
 
-            ' Issue #249
             cell = dgv.Item(1, dgv.RowCount - 1)
             cell.Style.ForeColor = If(HasCorrectType, Color.Black, Color.Red)
         Next
@@ -62,12 +61,11 @@ Public Class frmWallMapping
 
     Private Sub dgv_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) _
             Handles dgv.CellValueChanged
-        ' 20170509 issue #249
         If Not FormLoadingDone Or e.RowIndex = -1 Or e.ColumnIndex = -1 Then Return
         ' This function needs to correctly set the foreground color of red or black
 
 
-        ' #249 Proper approach, use get/set for revit section
+        ' Proper approach, use get/set for revit section
         Dim ETABS_WallSection As String = dgv.Rows(e.RowIndex).Cells(0).Value.ToString
         Dim Revit_WallSection As String = dgv.CurrentCell.Value.ToString
         Dim UseEquivalent As Boolean = String.Compare(Revit_WallSection, "Create Revit Structure equivalent", True) = 0
