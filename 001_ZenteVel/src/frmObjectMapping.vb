@@ -331,7 +331,7 @@ Friend Class frmObjectMapping
         Dim revitObjectMappedETABSObjectIndex As List(Of Integer)
         Dim i As Integer
         Dim ETABSId As Integer
-        Dim ETABLSindex As Integer
+        Dim ETABSIndex As Integer
 
         ' The same 0 test guards against a row from which no id could be read.
         If revitId = Nothing Then Exit Sub
@@ -354,11 +354,11 @@ Friend Class frmObjectMapping
             If revitObjectMappedETABSObjectIndex IsNot Nothing Then
                 lstETABS.Items.Clear()
                 For i = 0 To revitObjectMappedETABSObjectIndex.Count - 1
-                    ETABLSindex = revitObjectMappedETABSObjectIndex.Item(i)
+                    ETABSIndex = revitObjectMappedETABSObjectIndex.Item(i)
                     ' selectedindex starts at 0. If no mapped index equals ETABSSelectedindex, the
                     ' first row is selected but nothing is checked.
-                    If (ETABLSindex = revitObjectSelectedSectionIndex) Then selectedindex = i
-                    lstETABS.Items.Add(GetRevitLineSectionName(ETABLSindex), (ETABLSindex = revitObjectSelectedSectionIndex))
+                    If (ETABSIndex = revitObjectSelectedSectionIndex) Then selectedindex = i
+                    lstETABS.Items.Add(GetRevitLineSectionName(ETABSIndex), (ETABSIndex = revitObjectSelectedSectionIndex))
                 Next i
                 Me.lstETABS.SelectedIndex = selectedindex
             End If
@@ -402,7 +402,7 @@ Friend Class frmObjectMapping
         End If
     End Sub
 
-    Private Sub lstETABS2_ItemCheck(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.ItemCheckEventArgs) Handles lstETABS.ItemCheck
+    Private Sub lstETABS_ItemCheck(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.ItemCheckEventArgs) Handles lstETABS.ItemCheck
         Dim index As Integer
         Dim revitId As Integer
 

@@ -3,7 +3,7 @@ Public Class frmWallMapping
     Dim mWallTypeNames As List(Of String)
     Dim FormLoadingDone As Boolean
 
-    Private Sub frmFloorMapping_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub frmWallMapping_Load(sender As Object, e As EventArgs) Handles Me.Load
         FormLoadingDone = False
         CenterForm(Me)
 
