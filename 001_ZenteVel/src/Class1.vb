@@ -215,7 +215,7 @@ Public Class NewModelExportCommand
                 ' to IsUpdatingETABSModel and the update command writes -1. Both commands
                 ' write the same version values.
                 s_Model.VersionNo = 3
-                s_Model.Version = "2016.1"
+                s_Model.Version = ProgramVersion
                 s_Model.IsRevitModelAvailable = -1
                 s_Model.ModelAvailable = -1
                 s_Model.IsUpdatingETABSModel = 0
@@ -781,7 +781,7 @@ Public Class UpdateModelExportCommand
                 Return Result.Cancelled
             Else
                 s_Model.VersionNo = 3
-                s_Model.Version = "2016.1"
+                s_Model.Version = ProgramVersion
                 s_Model.IsRevitModelAvailable = -1
                 s_Model.ModelAvailable = -1
                 ' This flag is -1 so the written model is marked as an update of an existing
