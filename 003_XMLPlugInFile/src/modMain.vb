@@ -127,14 +127,14 @@ Module modMain
     End Function
 
     ' Check if directory exists, if not create it.
-    Private Function DirectoryExists(ByVal XMLFIleName As String) As Boolean
-        If System.IO.Directory.Exists(XMLFIleName & "\Autodesk\Revit\Addins\2016") Then
+    Private Function DirectoryExists(ByVal commonAppDataPath As String) As Boolean
+        If System.IO.Directory.Exists(commonAppDataPath & "\Autodesk\Revit\Addins\2016") Then
             DirectoryExists = True
             Exit Function
         End If
         ' CreateDirectory also creates any missing parent folders. If it throws, the Try in
         ' WriteXMLFile catches the error.
-        Dim di As IO.DirectoryInfo = IO.Directory.CreateDirectory(XMLFIleName & "\Autodesk\Revit\Addins\2016")
+        Dim di As IO.DirectoryInfo = IO.Directory.CreateDirectory(commonAppDataPath & "\Autodesk\Revit\Addins\2016")
         If di.Exists Then
             DirectoryExists = True
         Else
