@@ -62,12 +62,10 @@ public class EMSWrapper<T>
             // throws a NullReferenceException here, and the general catch below turns it into a
             // token with isError set. Callers must check isError on the returned token instead of
             // wrapping the call in try/catch.
-            Type weirdType = apiOutput.GetType();
-            string typeName = null;
             // The branch is chosen by the upper-cased simple type name, not by typeof comparisons.
             // Only the names STRING, DATASET and XMLDOCUMENT are matched. For any other T, output
             // stays empty and none of the HandleError branches below run.
-            typeName = weirdType.Name.ToUpper();
+            string typeName = apiOutput.GetType().Name.ToUpper();
 
             // Starting from an empty string, not null, lets the Length test below run even when no
             // branch matched. That case counts as a failed login rather than a crash.
@@ -79,13 +77,11 @@ public class EMSWrapper<T>
                 // The double cast through object is needed because C# will not cast an
                 // unconstrained generic T straight to DataSet. The cast only succeeds because the
                 // type name was checked on the line above.
-                DataSet graffitisSetVariable = (DataSet)(object)apiOutput;
-                output = EMSUtil.formEmsToken(graffitisSetVariable);
+                output = EMSUtil.formEmsToken((DataSet)(object)apiOutput);
             }
             else if (typeName.Equals("XMLDOCUMENT"))
             {
-                XmlDocument graffitisXmlVariable = (XmlDocument)(object)apiOutput;
-                output = EMSUtil.formEmsToken(graffitisXmlVariable);
+                output = EMSUtil.formEmsToken((XmlDocument)(object)apiOutput);
             }
             // An empty token text means the response held no session token, so the response is
             // treated as an error payload and given to HandleError. A non-empty value is wrapped
