@@ -37,10 +37,10 @@ namespace EMSApi.Tests
 
         private static string Refused(string endpoint)
         {
-            return "403 " + endpoint + " refused: the EMS stand-in refuses every request";
+            return EmsServer.Program.RefusalCode + " " + endpoint + " refused: the EMS stand-in refuses every request";
         }
 
-        // ---- job 1: sign-in and sessions ----
+        // ---- sign-in and sessions ----
 
         private static string SignIn<T>()
         {
@@ -79,7 +79,7 @@ namespace EMSApi.Tests
             }), result);
         }
 
-        // ---- job 2: every other call ----
+        // ---- every other call ----
 
         private static string OtherCalls<T>()
         {
@@ -132,7 +132,7 @@ namespace EMSApi.Tests
             Assert.Equal(Refused("getActivationById.json"), result);
         }
 
-        // ---- job 3: dateFormat ----
+        // ---- dateFormat ----
 
         [Fact]
         public void DateFormatPadsMonthAndDayAndDropsTheTime()
