@@ -84,7 +84,7 @@ Partial Module modExport
                             modExport.DuplicateSectionAndAutoSections(RevitProjectLines(frameS), RevitProjectLines(NumberRevitProjectLines))
                         End If
                     Else
-                        frameFamilyType = rexConverter.GetFamily(familyInstance, ECategoryType.StructuralFraming)
+                        frameFamilyType = rexConverter.GetFamily(familyInstance, ECategoryType.SECTION_PARAM)
                         Dim rexParameters As REXFamilyType_ParamSection = TryCast(frameFamilyType, REXFamilyType_ParamSection)
                         Dim rexSection As REXSectionParamDescription = If(rexParameters Is Nothing, Nothing, rexParameters.Parameters)
                         ' When no section is found, Nothing here becomes the enum's default value,

@@ -164,10 +164,10 @@ Partial Module modImport
                 Return False
             End If
             If Not offsetStart.IsZeroLength Then
-                analyticalModel.SetOffset(DB.Structure.AnalyticalElementSelector.StartPoint, offsetStartN)
+                analyticalModel.SetOffset(DB.Structure.AnalyticalElementSelector.StartOrBase, offsetStartN)
             End If
             If Not offsetEnd.IsZeroLength Then
-                analyticalModel.SetOffset(DB.Structure.AnalyticalElementSelector.EndPoint, offsetEndN)
+                analyticalModel.SetOffset(DB.Structure.AnalyticalElementSelector.EndOrTop, offsetEndN)
 
             End If
         Catch ex As Exception

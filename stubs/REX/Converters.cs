@@ -72,7 +72,7 @@ namespace REX.ContentGenerator.Converters
         public REXFamilyType GetFamily(Element element, ECategoryType category)
         {
             var instance = element as FamilyInstance;
-            if (category != ECategoryType.StructuralFraming || instance == null) return null;
+            if (category != ECategoryType.SECTION_PARAM || instance == null) return null;
             if (instance.StructuralType != StructuralType.Beam && instance.StructuralType != StructuralType.Brace
                 && instance.StructuralType != StructuralType.Column) return null;
 

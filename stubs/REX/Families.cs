@@ -2,7 +2,7 @@
 // family type with a parametric section (shape and dimensions in metres).
 namespace REX.ContentGenerator.Families
 {
-    public enum ECategoryType { StructuralFraming = 1 }
+    public enum ECategoryType { SECTION_PARAM = 1 }
 
     /// <summary>
     /// Section shapes. Values start at 1, so an unset value (0) is no shape. The short names are the

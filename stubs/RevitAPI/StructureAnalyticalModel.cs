@@ -14,7 +14,7 @@ namespace Autodesk.Revit.DB.Structure
     /// <summary>Values are the stand-in's own, except AllRigidLinks = 6, which the add-in reaches by number.</summary>
     public enum AnalyticalCurveType { RawCurves = 0, ActiveCurves = 1, RigidLinkHead = 2, RigidLinkTail = 3, AllRigidLinks = 6 }
 
-    public enum AnalyticalElementSelector { StartPoint, EndPoint }
+    public enum AnalyticalElementSelector { StartOrBase, EndOrTop }
 
     public enum LoadNatureCategory { Dead, Live, Wind, Snow, RoofLive, Seismic, Temperature, Accidental }
 
@@ -97,8 +97,8 @@ namespace Autodesk.Revit.DB.Structure
         {
             if (offset == null) throw new ArgumentNullException(nameof(offset));
             if (!IsMember) throw new InvalidOperationException("Only a member's analytical model has end offsets.");
-            if (selector == AnalyticalElementSelector.StartPoint) m_startOffset = offset;
-            else if (selector == AnalyticalElementSelector.EndPoint) m_endOffset = offset;
+            if (selector == AnalyticalElementSelector.StartOrBase) m_startOffset = offset;
+            else if (selector == AnalyticalElementSelector.EndOrTop) m_endOffset = offset;
             else throw new ArgumentOutOfRangeException(nameof(selector));
         }
 
