@@ -185,12 +185,12 @@ Module ZenleLixXRevitGeom
          Dim YAD As Double      ' --- YD Area Determinant
          Dim ZAD As Double      ' --- ZD Area Determinant
 
-         YAD = FindDeterminant(hi, yi, zi, hj, yj, zj, hk, yk, zk)
-         XAD = FindDeterminant(xi, hi, zi, xj, hj, zj, xk, hk, zk)
+         XAD = FindDeterminant(hi, yi, zi, hj, yj, zj, hk, yk, zk)
+         YAD = FindDeterminant(xi, hi, zi, xj, hj, zj, xk, hk, zk)
          ZAD = FindDeterminant(xi, yi, hi, xj, yj, hj, xk, yk, hk)
 
-         a = YAD / AD
-         b = XAD / AD
+         a = XAD / AD
+         b = YAD / AD
          c = ZAD / AD
       End If
 
