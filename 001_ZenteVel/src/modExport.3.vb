@@ -122,7 +122,7 @@ Partial Module modExport
                     Dim offsetJz As Double = 0
                     ' The cardinal point and offsets come from the whole instance, so every
                     ' segment receives the same values.
-                    Dim cardinalPointVal As Integer = GetFrameCardinalPoint(familyInstance, offsetIy, offsetIz, offsetJy, offsetJz)
+                    Dim cardinalPointVal As Integer = GetFrameCardinalPoint(familyInstance, offsetIz, offsetIy, offsetJz, offsetJy)
 
                     'sometimes when Revit can't import a family... it doesnt create an autosection so we need to create one when it is missing:
                     If RevitProjectLines(NumberRevitProjectLines).AutoSections Is Nothing Then ReDim RevitProjectLines(NumberRevitProjectLines).AutoSections(0)
@@ -134,15 +134,15 @@ Partial Module modExport
                         .Parameters(1).Name = "Cardinal Point"
                         .Parameters(1).LValue = cardinalPointVal
                         .Parameters(2).Name = "Offset I"
-                        ' The y offsets go to "Offset I" and "Offset J", and the z offsets go to
+                        ' The z offsets go to "Offset I" and "Offset J", and the y offsets go to
                         ' "OffsetY I" and "OffsetY J".
-                        .Parameters(2).DValue = offsetIy
+                        .Parameters(2).DValue = offsetIz
                         .Parameters(3).Name = "Offset J"
-                        .Parameters(3).DValue = offsetJy
+                        .Parameters(3).DValue = offsetJz
                         .Parameters(4).Name = "OffsetY I"
-                        .Parameters(4).DValue = offsetIz
+                        .Parameters(4).DValue = offsetIy
                         .Parameters(5).Name = "OffsetY J"
-                        .Parameters(5).DValue = offsetJz
+                        .Parameters(5).DValue = offsetJy
                     End With
                 End With
             Next
@@ -230,8 +230,8 @@ Partial Module modExport
         ' single line gives its two end points, a single raw arc gives its tessellation, and
         ' anything else gives the tessellation of the first active curve.
         If model Is Nothing Then Return Nothing
-        Dim listY As IList(Of Curve) = model.GetCurves(AnalyticalCurveType.ActiveCurves)
-        If listY Is Nothing OrElse listY.Count = 0 Then Return Nothing
+        Dim activeCurves As IList(Of Curve) = model.GetCurves(AnalyticalCurveType.ActiveCurves)
+        If activeCurves Is Nothing OrElse activeCurves.Count = 0 Then Return Nothing
         Dim arcFamInstCurve As IList(Of Curve) = model.GetCurves(AnalyticalCurveType.RawCurves)
         ' An arc is recognised only when there is exactly one raw curve and it is an Arc. Several
         ' raw curves are never treated as an arc.
@@ -239,9 +239,9 @@ Partial Module modExport
         Dim retPoints As List(Of XYZ)
 
         'for spline splices, I need to create a list of points from all the curves
-        If listY.Count > 1 And Not retArc Then
+        If activeCurves.Count > 1 And Not retArc Then
             retPoints = New List(Of XYZ)
-            For Each item As Curve In listY
+            For Each item As Curve In activeCurves
                 ' Tessellate includes each curve's end points, so where two curves meet the shared
                 ' point appears twice in a row, and the segment between those two entries has
                 ' equal start and end.
@@ -252,7 +252,7 @@ Partial Module modExport
         'for most regular framing members, we will get 1 linear curve... without arcs
         'revit uses the analytical model curves and rigid link curves to... in a way... "fit" arcs to beams, columns and braces in the analytical model.
         'in this program, I am mashing a Line with Rigid Links and Arcs, into one line, but we need to grab them seperately fromt he analytical model using arcFamInstCurve
-        Dim retCurve As Curve = listY(0)
+        Dim retCurve As Curve = activeCurves(0)
         If TypeOf retCurve Is Line And Not retArc Then 'for a frame that is just a straight line- no arcs
             'return a set of points for just a straight line. (unless it is a spline)
             Dim pt1 As XYZ = retCurve.GetEndPoint(0)
@@ -286,8 +286,7 @@ Partial Module modExport
             ' An entity whose Schema is Nothing holds no stored data, so the older lookup is used,
             ' just as when the schema itself is missing.
             If retEntity Is Nothing OrElse retEntity.Schema Is Nothing Then
-                Dim oldstyle As String = RetrieveETABSGUID(f)
-                Return oldstyle
+                Return RetrieveETABSGUID(f)
             End If
             ' The GUIDs are joined with commas, so ["a","b"] gives "a,b" and an empty list gives
             ' "".
@@ -305,8 +304,7 @@ Partial Module modExport
         Catch ex As Exception
             ' Any failure reading extensible storage falls back to the older lookup instead of
             ' failing the export.
-            Dim oldStyle As String = RetrieveETABSGUID(f)
-            Return oldStyle
+            Return RetrieveETABSGUID(f)
         End Try
     End Function
 
