@@ -1372,23 +1372,23 @@ Module modVer3
 
         End Function
 
-        Public Sub FindNumberFloorsWallsAndOpenings(ByRef noNoFloors As Integer, ByRef noWalls As Integer, ByRef noOpenings As Integer)
+        Public Sub FindNumberFloorsWallsAndOpenings(ByRef noFloors As Integer, ByRef noWalls As Integer, ByRef noOpenings As Integer)
 
-            noNoFloors = 0
+            noFloors = 0
             noWalls = 0
             noOpenings = 0
 
-            Dim isArea As Integer
-            For isArea = 1 To NumberRevitFloors
-                If RevitFloors(isArea).IsOpening Then
+            Dim iArea As Integer
+            For iArea = 1 To NumberRevitFloors
+                If RevitFloors(iArea).IsOpening Then
                     noOpenings += 1
                 Else
-                    noNoFloors += 1
+                    noFloors += 1
                 End If
             Next
 
-            For isArea = 1 To NumberRevitWalls
-                If RevitWalls(isArea).IsOpening <> 0 Then
+            For iArea = 1 To NumberRevitWalls
+                If RevitWalls(iArea).IsOpening <> 0 Then
                     noOpenings += 1
                 Else
                     noWalls += 1
@@ -3288,13 +3288,13 @@ Module modVer3
         ''' </summary>
         Public ReadOnly Property HasFirstArea() As Integer
             Get
-                Dim curLen As Integer
+                Dim hasArea As Integer
                 If Areas Is Nothing OrElse Areas.Length < 2 Then
-                    curLen = 0
+                    hasArea = 0
                 Else
-                    curLen = 1
+                    hasArea = 1
                 End If
-                Return CInt(CBool(curLen))
+                Return CInt(CBool(hasArea))
             End Get
         End Property
 
