@@ -136,7 +136,7 @@ Partial Module modExport
 
         Dim sectionTypeStr As String
         Dim sectionParameters As List(Of Double)
-        Dim feetToCmScaleFactor As Double
+        Dim meterToFeetScaleFactor As Double
         Dim l_RevitParameterNameList As List(Of String)
         Dim secType As ESectionType
         Dim d As REXSectionParamDimensions
@@ -149,19 +149,19 @@ Partial Module modExport
         l_RevitParameterNameList = Nothing
         ' The factor equals the number of feet in one metre, and every dimension below is
         ' multiplied by it. A width of 0.3 becomes about 0.984.
-        feetToCmScaleFactor = 3.280839895013123
+        meterToFeetScaleFactor = OneMeterInFeet
         sectionTypeStr = ""
 
         Select Case secType
 
             Case ESectionType.SST_SteelBuiltUpIsection
-                sectionParameters.Add(d.b * feetToCmScaleFactor)
+                sectionParameters.Add(d.b * meterToFeetScaleFactor)
                 ' The depth adds both flange thicknesses to d.h, so d.h is treated as the distance
                 ' between the flanges. For h = 0.5 and tf = 0.02 the exported depth is 0.54 ×
                 ' 3.2808, about 1.772.
-                sectionParameters.Add((d.h + 2.0 * d.tf) * feetToCmScaleFactor)
-                sectionParameters.Add(d.tf * feetToCmScaleFactor)
-                sectionParameters.Add(d.tw * feetToCmScaleFactor)
+                sectionParameters.Add((d.h + 2.0 * d.tf) * meterToFeetScaleFactor)
+                sectionParameters.Add(d.tf * meterToFeetScaleFactor)
+                sectionParameters.Add(d.tw * meterToFeetScaleFactor)
                 l_RevitParameterNameList = SteelISectionParameters
                 ' Every structural type other than Column, including Brace, gets the beam type
                 ' name.
@@ -174,28 +174,28 @@ Partial Module modExport
             Case ESectionType.SST_SteelRoundBar
                 ' Taking the larger of b and d yields a diameter whichever of the two the
                 ' converter filled. With b = 0 and d = 0.3 the result is about 0.984.
-                sectionParameters.Add(Math.Max(d.b * feetToCmScaleFactor, d.d * feetToCmScaleFactor))
+                sectionParameters.Add(Math.Max(d.b * meterToFeetScaleFactor, d.d * meterToFeetScaleFactor))
                 l_RevitParameterNameList = RoundBarSectionParameters
                 sectionTypeStr = "ROUND BAR"
 
             Case ESectionType.SST_ReinforcedConcreteRoundColumn
-                sectionParameters.Add(Math.Max(d.b * feetToCmScaleFactor, d.d * feetToCmScaleFactor))
+                sectionParameters.Add(Math.Max(d.b * meterToFeetScaleFactor, d.d * meterToFeetScaleFactor))
                 l_RevitParameterNameList = SquareOrRoundSectionParameters
                 sectionTypeStr = "CONCRETE-ROUND-COLUMN"
 
             Case ESectionType.SST_SteelBuiltUpBoxSection, ESectionType.SST_CFTBoxSection
-                sectionParameters.Add(d.b * feetToCmScaleFactor)
-                sectionParameters.Add((d.h + 2.0 * d.tf) * feetToCmScaleFactor)
-                sectionParameters.Add(d.tf * feetToCmScaleFactor)
-                sectionParameters.Add(d.tw * feetToCmScaleFactor)
+                sectionParameters.Add(d.b * meterToFeetScaleFactor)
+                sectionParameters.Add((d.h + 2.0 * d.tf) * meterToFeetScaleFactor)
+                sectionParameters.Add(d.tf * meterToFeetScaleFactor)
+                sectionParameters.Add(d.tw * meterToFeetScaleFactor)
                 l_RevitParameterNameList = SteelISectionParameters
                 sectionTypeStr = "BUILT-UP-BOX"
 
             Case ESectionType.SST_RolledWideFlange
-                sectionParameters.Add(d.b * feetToCmScaleFactor)
-                sectionParameters.Add((d.h + 2.0 * d.tf) * feetToCmScaleFactor)
-                sectionParameters.Add(d.tf * feetToCmScaleFactor)
-                sectionParameters.Add(d.tw * feetToCmScaleFactor)
+                sectionParameters.Add(d.b * meterToFeetScaleFactor)
+                sectionParameters.Add((d.h + 2.0 * d.tf) * meterToFeetScaleFactor)
+                sectionParameters.Add(d.tf * meterToFeetScaleFactor)
+                sectionParameters.Add(d.tw * meterToFeetScaleFactor)
                 l_RevitParameterNameList = SteelISectionParameters
                 If Not strtype = StructuralType.Column Then
                     sectionTypeStr = "W-WIDE FLANGE"
@@ -204,31 +204,31 @@ Partial Module modExport
                 End If
 
             Case ESectionType.SST_SteelBuiltUpUnsymmetricIsection
-                sectionParameters.Add(d.b1 * feetToCmScaleFactor)
-                sectionParameters.Add(d.b2 * feetToCmScaleFactor)
-                sectionParameters.Add((d.h + d.tf1 + d.tf2) * feetToCmScaleFactor)
-                sectionParameters.Add(d.tf1 * feetToCmScaleFactor)
-                sectionParameters.Add(d.tf2 * feetToCmScaleFactor)
-                sectionParameters.Add(d.tw * feetToCmScaleFactor)
+                sectionParameters.Add(d.b1 * meterToFeetScaleFactor)
+                sectionParameters.Add(d.b2 * meterToFeetScaleFactor)
+                sectionParameters.Add((d.h + d.tf1 + d.tf2) * meterToFeetScaleFactor)
+                sectionParameters.Add(d.tf1 * meterToFeetScaleFactor)
+                sectionParameters.Add(d.tf2 * meterToFeetScaleFactor)
+                sectionParameters.Add(d.tw * meterToFeetScaleFactor)
 
             Case ESectionType.SST_ReinforcedConcreteLbeam
                 ' For a column this branch adds nothing and no name list is set. The block below
                 ' then writes nothing, and rLine keeps its earlier section data.
                 If (strtype = StructuralType.Beam Or strtype = StructuralType.Brace) Then
-                    sectionParameters.Add(d.b * feetToCmScaleFactor)
-                    sectionParameters.Add(d.h * feetToCmScaleFactor)
+                    sectionParameters.Add(d.b * meterToFeetScaleFactor)
+                    sectionParameters.Add(d.h * meterToFeetScaleFactor)
                     ' The third and fourth values are the width less the web and the height less
                     ' the flange. For b = 0.4, tw = 0.15, h = 0.6 and tf = 0.2 they are 0.25 and
                     ' 0.4 before scaling.
-                    sectionParameters.Add((d.b - d.tw) * feetToCmScaleFactor)
-                    sectionParameters.Add((d.h - d.tf) * feetToCmScaleFactor)
+                    sectionParameters.Add((d.b - d.tw) * meterToFeetScaleFactor)
+                    sectionParameters.Add((d.h - d.tf) * meterToFeetScaleFactor)
                     l_RevitParameterNameList = PrecastLShapedTeeOrInvertedTeeParameters
                     sectionTypeStr = "PRECAST-L SHAPED BEAM"
                 End If
 
             Case ESectionType.SST_ReinforcedConcreteRectangularSection
-                sectionParameters.Add(d.b * feetToCmScaleFactor)
-                sectionParameters.Add(d.h * feetToCmScaleFactor)
+                sectionParameters.Add(d.b * meterToFeetScaleFactor)
+                sectionParameters.Add(d.h * meterToFeetScaleFactor)
                 l_RevitParameterNameList = RectangularSectionParameters
                 If Not strtype = StructuralType.Column Then
                     sectionTypeStr = "CONCRETE-RECTANGULAR BEAM"
@@ -237,9 +237,9 @@ Partial Module modExport
                 End If
 
             Case ESectionType.SST_HSSRectangularSection
-                sectionParameters.Add(d.b * feetToCmScaleFactor)
-                sectionParameters.Add(d.h * feetToCmScaleFactor)
-                sectionParameters.Add(d.t * feetToCmScaleFactor)
+                sectionParameters.Add(d.b * meterToFeetScaleFactor)
+                sectionParameters.Add(d.h * meterToFeetScaleFactor)
+                sectionParameters.Add(d.t * meterToFeetScaleFactor)
                 l_RevitParameterNameList = RectangularTubeSectionParameters
                 If Not strtype = StructuralType.Column Then
                     sectionTypeStr = "HSS-HOLLOW STRUCTURAL SECTION"
@@ -250,18 +250,18 @@ Partial Module modExport
 
             Case ESectionType.SST_RexPrecastSingleTee
                 If (strtype = StructuralType.Beam Or strtype = StructuralType.Brace) Then
-                    sectionParameters.Add(d.b * feetToCmScaleFactor)
-                    sectionParameters.Add((d.h + d.tf) * feetToCmScaleFactor)
-                    sectionParameters.Add(d.tw * feetToCmScaleFactor)
-                    sectionParameters.Add(d.tf * feetToCmScaleFactor)
-                    sectionParameters.Add(d.tw * feetToCmScaleFactor)
+                    sectionParameters.Add(d.b * meterToFeetScaleFactor)
+                    sectionParameters.Add((d.h + d.tf) * meterToFeetScaleFactor)
+                    sectionParameters.Add(d.tw * meterToFeetScaleFactor)
+                    sectionParameters.Add(d.tf * meterToFeetScaleFactor)
+                    sectionParameters.Add(d.tw * meterToFeetScaleFactor)
                     l_RevitParameterNameList = RexPrecastSingleTeeParameters
                     sectionTypeStr = "PRECAST-SINGLE TEE"
                 End If
 
             Case ESectionType.SST_SteelRoundHssSection
-                sectionParameters.Add(d.d * feetToCmScaleFactor)
-                sectionParameters.Add(d.t * feetToCmScaleFactor)
+                sectionParameters.Add(d.d * meterToFeetScaleFactor)
+                sectionParameters.Add(d.t * meterToFeetScaleFactor)
                 l_RevitParameterNameList = RoundTubeSectionParameters
                 If Not strtype = StructuralType.Column Then
                     sectionTypeStr = "HSS-ROUND STRUCTURAL TUBING"
