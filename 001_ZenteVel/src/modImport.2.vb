@@ -61,10 +61,10 @@ Partial Module modImport
 
                     XMLMainElementAdd("Update-Wall", "5", 0, Nothing, Nothing)
 
-                    Dim createNew As Boolean = False
-                    Dim index As Integer = UpdateOneRevitWallOpening(AutodeskModel, rvtOpening, createNew)
+                    Dim eraseIt As Boolean = False
+                    Dim index As Integer = UpdateOneRevitWallOpening(AutodeskModel, rvtOpening, eraseIt)
                     ' A replaced opening goes only to IDSet and is not recorded in openingsToIDs.
-                    If createNew Then
+                    If eraseIt Then
                         ' updates to the Tool version of Revit and deletes 
                         ' the previous element
                         IDSet.Add(ele.Id)
@@ -140,18 +140,17 @@ Partial Module modImport
 
                 XMLMainElementAdd("Update-Floor", "6", 0, Nothing, Nothing)
 
-                Dim createNew As Boolean = False
-                Dim metElevBounds As Boolean = False
-                Dim indices As List(Of Integer) = UpdateOneRevitFloor(AutodeskModel, rvtFloor, createNew, metElevBounds)
+                Dim replaceIt As Boolean = False
+                Dim eraseIt As Boolean = False
+                Dim indices As List(Of Integer) = UpdateOneRevitFloor(AutodeskModel, rvtFloor, replaceIt, eraseIt)
 
-                ' metElevBounds takes precedence: such a floor goes only to IDSet, whatever
-                ' createNew says.
-                If metElevBounds Then
-                    ' The element is part of the "To Revit Elements set" because it falls within the 
-                    ' elevated region 
+                ' eraseIt takes precedence: such a floor goes only to IDSet, whatever
+                ' replaceIt says.
+                If eraseIt Then
+                    ' The element is part of the "To Revit Elements set" because it is to be erased
                     IDSet.Add(ele.Id)
                 ElseIf Not indices Is Nothing Then
-                    If createNew Then
+                    If replaceIt Then
                         For Each index As Integer In indices
                             ' The element is set to be delete an the name is recycled for use in the 
                             ' replacing frame
@@ -227,16 +226,15 @@ Partial Module modImport
 
                 XMLMainElementAdd("Update-Floor", "6", 0, Nothing, Nothing)
 
-                Dim createNew As Boolean = False
-                Dim metElevBounds As Boolean = False
-                Dim indices As List(Of Integer) = UpdateOneRevitFloorOpening(AutodeskModel, rvtOpening, createNew, metElevBounds)
+                Dim replaceIt As Boolean = False
+                Dim eraseIt As Boolean = False
+                Dim indices As List(Of Integer) = UpdateOneRevitFloorOpening(AutodeskModel, rvtOpening, replaceIt, eraseIt)
 
-                If metElevBounds Then
-                    ' The element is part of the "To Revit Elements set" because it falls within the 
-                    ' elevated region 
+                If eraseIt Then
+                    ' The element is part of the "To Revit Elements set" because it is to be erased
                     IDSet.Add(ele.Id)
                 ElseIf Not indices Is Nothing Then
-                    If createNew Then
+                    If replaceIt Then
                         For Each index As Integer In indices
                             ' The element is set to be delete an the name is recycled for use in the 
                             ' replacing frame
@@ -321,41 +319,40 @@ Partial Module modImport
                     System.Windows.Forms.Application.DoEvents()
                 End If
 
-                Dim isV3Vert As Boolean = False
-                Dim createNew As Boolean = False
-                Dim createNewFrame As Boolean = False
-                Dim frameDispl As XYZ = New XYZ(0, 0, 0)
-                Dim metElevBounds As Boolean = False
-                Dim indices As List(Of Integer) = UpdateOneFrameModel(AutodeskModel, frameModel, isV3Vert, createNew,
-                                                                      createNewFrame, frameDispl, metElevBounds)
+                Dim moveIt As Boolean = False
+                Dim replaceIt As Boolean = False
+                Dim eraseIt As Boolean = False
+                Dim displacement As XYZ = New XYZ(0, 0, 0)
+                Dim isPrecastSlab As Boolean = False
+                Dim indices As List(Of Integer) = UpdateOneFrameModel(AutodeskModel, frameModel, moveIt, replaceIt,
+                                                                      eraseIt, displacement, isPrecastSlab)
 
-                ' createNewFrame sends the element only to IDSet. The move and replace maps are
-                ' filled only when it is false and metElevBounds is false.
-                If createNewFrame Then
-                    ' The element is part of the "To Revit Elements set" because it falls within the 
-                    ' elevated region 
+                ' eraseIt sends the element only to IDSet. The move and replace maps are
+                ' filled only when it is false and isPrecastSlab is false.
+                If eraseIt Then
+                    ' The element is part of the "To Revit Elements set" because it is to be erased
                     IDSet.Add(ele.Id)
-                ElseIf Not indices Is Nothing And Not metElevBounds Then
-                    If createNew Then
+                ElseIf Not indices Is Nothing And Not isPrecastSlab Then
+                    If replaceIt Then
                         For Each index As Integer In indices
                             ' The element is set to be delete an the name is recycled for use in the 
                             ' replacing frame
                             framesToReplaceIds(index) = ele.Id
                         Next
-                    ElseIf (isV3Vert) Then
+                    ElseIf (moveIt) Then
                         ' Keys are the Revit element id, not the model index. Only the first index
                         ' is kept, and the displacement is stored under the same key.
                         framesToMoveIds(ele.Id.IntegerValue) = indices.First
-                        frameDisplacements(ele.Id.IntegerValue) = frameDispl
+                        frameDisplacements(ele.Id.IntegerValue) = displacement
                     End If
                 End If
 
-                ' This test is separate from the one above, so an element moved as vertical, or
-                ' one sent to IDSet, still lands in frames when createNew is false and indices is
+                ' This test is separate from the one above, so an element moved, or
+                ' one sent to IDSet, still lands in frames when replaceIt is false and indices is
                 ' not empty.
-                If Not createNew AndAlso (Not indices Is Nothing) AndAlso (indices.Count >= 1) Then
-                    If metElevBounds Then
-                        ' Elements within the elevated bounds are keyed by their first index only.
+                If Not replaceIt AndAlso (Not indices Is Nothing) AndAlso (indices.Count >= 1) Then
+                    If isPrecastSlab Then
+                        ' Precast slabs are keyed by their first index only.
                         ' Later elements with the same index overwrite earlier ones.
                         etabsFloorsInRevit(indices.First) = ele.Id
                     Else
