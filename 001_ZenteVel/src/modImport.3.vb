@@ -353,24 +353,24 @@ Partial Module modImport
         If ImportDesigns Then
             'line load is in same plane?
             Dim onePlane As Boolean = False
-            Dim shortLoadFrame As Double = 0.0000006852177964766101
+            Dim forceVectorTol As Double = 0.0000006852177964766101
             'does line segment have a force(separate for X, Y and Z forces)
-            Dim Force1X As Boolean = (Math.Abs(aLineLoad.ForceVector1.X) > shortLoadFrame) Or (Math.Abs(aLineLoad.ForceVector2.X) > shortLoadFrame)
-            Dim Force1Y As Boolean = (Math.Abs(aLineLoad.ForceVector1.Y) > shortLoadFrame) Or (Math.Abs(aLineLoad.ForceVector2.Y) > shortLoadFrame)
-            Dim Force1Z As Boolean = (Math.Abs(aLineLoad.ForceVector1.Z) > shortLoadFrame) Or (Math.Abs(aLineLoad.ForceVector2.Z) > shortLoadFrame)
+            Dim Force1X As Boolean = (Math.Abs(aLineLoad.ForceVector1.X) > forceVectorTol) Or (Math.Abs(aLineLoad.ForceVector2.X) > forceVectorTol)
+            Dim Force1Y As Boolean = (Math.Abs(aLineLoad.ForceVector1.Y) > forceVectorTol) Or (Math.Abs(aLineLoad.ForceVector2.Y) > forceVectorTol)
+            Dim Force1Z As Boolean = (Math.Abs(aLineLoad.ForceVector1.Z) > forceVectorTol) Or (Math.Abs(aLineLoad.ForceVector2.Z) > forceVectorTol)
 
             'are the forces at the beginning and end of line the same for X, Y and Z
-            Dim Force1XEQUAL2X As Boolean = (Math.Abs(aLineLoad.ForceVector1.X - aLineLoad.ForceVector2.X) < shortLoadFrame)
-            Dim Force1YEQUAL2Y As Boolean = (Math.Abs(aLineLoad.ForceVector1.Y - aLineLoad.ForceVector2.Y) < shortLoadFrame)
-            Dim Force1ZEQUAL2Z As Boolean = (Math.Abs(aLineLoad.ForceVector1.Z - aLineLoad.ForceVector2.Z) < shortLoadFrame)
+            Dim Force1XEQUAL2X As Boolean = (Math.Abs(aLineLoad.ForceVector1.X - aLineLoad.ForceVector2.X) < forceVectorTol)
+            Dim Force1YEQUAL2Y As Boolean = (Math.Abs(aLineLoad.ForceVector1.Y - aLineLoad.ForceVector2.Y) < forceVectorTol)
+            Dim Force1ZEQUAL2Z As Boolean = (Math.Abs(aLineLoad.ForceVector1.Z - aLineLoad.ForceVector2.Z) < forceVectorTol)
             'does line segment have a moment(separate for Mx, My and Mz moments)
-            Dim Mom1X As Boolean = (Math.Abs(aLineLoad.MomentVector1.X) > shortLoadFrame) Or (Math.Abs(aLineLoad.MomentVector2.X) > shortLoadFrame)
-            Dim Mom1Y As Boolean = (Math.Abs(aLineLoad.MomentVector1.Y) > shortLoadFrame) Or (Math.Abs(aLineLoad.MomentVector2.Y) > shortLoadFrame)
-            Dim Mom1Z As Boolean = (Math.Abs(aLineLoad.MomentVector1.Z) > shortLoadFrame) Or (Math.Abs(aLineLoad.MomentVector2.Z) > shortLoadFrame)
+            Dim Mom1X As Boolean = (Math.Abs(aLineLoad.MomentVector1.X) > forceVectorTol) Or (Math.Abs(aLineLoad.MomentVector2.X) > forceVectorTol)
+            Dim Mom1Y As Boolean = (Math.Abs(aLineLoad.MomentVector1.Y) > forceVectorTol) Or (Math.Abs(aLineLoad.MomentVector2.Y) > forceVectorTol)
+            Dim Mom1Z As Boolean = (Math.Abs(aLineLoad.MomentVector1.Z) > forceVectorTol) Or (Math.Abs(aLineLoad.MomentVector2.Z) > forceVectorTol)
             'are the moments at the beginning and end of line the same for X, Y and Z
-            Dim Mom1XEQUAl2X As Boolean = (Math.Abs(aLineLoad.MomentVector1.X - aLineLoad.MomentVector2.X) < shortLoadFrame)
-            Dim Mom1YEQUAL2Y As Boolean = (Math.Abs(aLineLoad.MomentVector1.Y - aLineLoad.MomentVector2.Y) < shortLoadFrame)
-            Dim Mom1ZEQUAL2Z As Boolean = (Math.Abs(aLineLoad.MomentVector1.Z - aLineLoad.MomentVector2.Z) < shortLoadFrame)
+            Dim Mom1XEQUAl2X As Boolean = (Math.Abs(aLineLoad.MomentVector1.X - aLineLoad.MomentVector2.X) < forceVectorTol)
+            Dim Mom1YEQUAL2Y As Boolean = (Math.Abs(aLineLoad.MomentVector1.Y - aLineLoad.MomentVector2.Y) < forceVectorTol)
+            Dim Mom1ZEQUAL2Z As Boolean = (Math.Abs(aLineLoad.MomentVector1.Z - aLineLoad.MomentVector2.Z) < forceVectorTol)
 
             'if no load on line is not in plane, includes linear, quadratic, and cubic.
 

@@ -37,20 +37,20 @@ Partial Module modImport
         Dim areaLoadLoadCase As Element
         Dim areaLoadLoadCaseElement As LoadCase
         Dim zenlelixAreaLoadsIndices As List(Of Integer)
-        Dim typeMark As String
-        Dim pEngineeringDataUnit As Parameter
+        Dim etabsGuid As String
+        Dim commentsParameter As Parameter
         Dim loadCaseIsCorrect As Boolean
         Dim loadDistributionChanged As Boolean
         Dim littleLoadX As Double
         Dim littleLoadY As Double
         Dim littleLoadZ As Double
 
-        typeMark = ""
-        pEngineeringDataUnit = anAreaLoad.Parameter(CType(-1015083, BuiltInParameter))
-        If pEngineeringDataUnit IsNot Nothing Then typeMark = pEngineeringDataUnit.AsString
+        etabsGuid = ""
+        commentsParameter = anAreaLoad.Parameter(CType(-1015083, BuiltInParameter))
+        If commentsParameter IsNot Nothing Then etabsGuid = commentsParameter.AsString
 
         zenlelixAreaLoadsIndices = AutodeskModel.GetRevitAreaLoadIndices(anAreaLoad.Id.IntegerValue,
-                                                                    anAreaLoad.UniqueId, typeMark)
+                                                                    anAreaLoad.UniqueId, etabsGuid)
 
         'If the relevant revit area load was not found in the ZenleLix Loads list
         If zenlelixAreaLoadsIndices Is Nothing Then
@@ -74,9 +74,9 @@ Partial Module modImport
 
             ' An absent component counts as already erased, and OrElse skips the lookup for it. So
             ' a load with all components zero is always erased when designs are imported.
-            oldForceVectorXerased = Not oldForceVectorX OrElse AutodeskModel.wasAreaLoadXErased(anAreaLoad.UniqueId, typeMark)
-            oldForceVectorYerased = Not oldForceVectorY OrElse AutodeskModel.wasAreaLoadYErased(anAreaLoad.UniqueId, typeMark)
-            oldForceVectorZerased = Not oldForceVectorZ OrElse AutodeskModel.wasAreaLoadZErased(anAreaLoad.UniqueId, typeMark)
+            oldForceVectorXerased = Not oldForceVectorX OrElse AutodeskModel.wasAreaLoadXErased(anAreaLoad.UniqueId, etabsGuid)
+            oldForceVectorYerased = Not oldForceVectorY OrElse AutodeskModel.wasAreaLoadYErased(anAreaLoad.UniqueId, etabsGuid)
+            oldForceVectorZerased = Not oldForceVectorZ OrElse AutodeskModel.wasAreaLoadZErased(anAreaLoad.UniqueId, etabsGuid)
 
             ' The load survives if any present component was not erased in the model.
             eraseIt = oldForceVectorXerased AndAlso oldForceVectorYerased AndAlso oldForceVectorZerased
@@ -372,7 +372,7 @@ Partial Module modImport
         Dim zenlelixMatNumber As Integer
         Dim revitMaterialName As String
         Dim revitMaterialId As ElementId
-        Dim transFormThickness As Double = 1 / 96
+        Dim eighthInch As Double = 1 / 96
         Dim DeckThicknessIsCorrect As Boolean
 
         Try
@@ -410,7 +410,7 @@ Partial Module modImport
                     revitfloor.FloorType = newFloorType
                     If logIt Then LogChange("Changed Floor type", revitfloor.Id, "to " & newFloorType.Name)
                     If ZENLELIXFloor.isDeck Then
-                        Call SetDoubleParameter(revitfloor, CType(-1001951, BuiltInParameter), ZENLELIXFloor.TotalThickness, transFormThickness, DeckThicknessIsCorrect)
+                        Call SetDoubleParameter(revitfloor, CType(-1001951, BuiltInParameter), ZENLELIXFloor.TotalThickness, eighthInch, DeckThicknessIsCorrect)
                     End If
                 End If
                 Exit Sub
@@ -429,7 +429,7 @@ Partial Module modImport
             revitfloor.FloorType = newFloorType
             If logIt Then LogChange("Changed Floor type", revitfloor.Id, "to " & newFloorType.Name)
             If ZENLELIXFloor.isDeck Then
-                Call SetDoubleParameter(revitfloor, CType(-1001951, BuiltInParameter), ZENLELIXFloor.TotalThickness, transFormThickness, DeckThicknessIsCorrect)
+                Call SetDoubleParameter(revitfloor, CType(-1001951, BuiltInParameter), ZENLELIXFloor.TotalThickness, eighthInch, DeckThicknessIsCorrect)
             End If
 
             AvailableFloorTypes(wantedSectionName) = revitfloor.FloorType

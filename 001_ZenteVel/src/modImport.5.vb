@@ -476,11 +476,11 @@ Partial Module modImport
 
             Dim planeArea = GetAreaLoadPlaneArea(ZENLELIXAreaLoad)
 
-            Dim NumberArcs As Integer
-            Dim ArcStartPt As Integer
-            Dim NumberofArcs_AreaLoad As Integer = modImportNew.CountAreaArcs(planeArea, csiarcs, ArcStartPt, NumberArcs)
+            Dim cwArcCount As Integer
+            Dim ccwArcCount As Integer
+            Dim NumberofArcs_AreaLoad As Integer = modImportNew.CountAreaArcs(planeArea, csiarcs, ccwArcCount, cwArcCount)
 
-            Dim TextureRotationAngle As Double
+            Dim minZ As Double
             Dim curveDirectionIsPositive As Boolean
             Dim curves As List(Of Curve)
             ' The arc-aware path is used only for horizontal shells that have arcs.
@@ -488,7 +488,7 @@ Partial Module modImport
             ' used.
             If (NumberofArcs_AreaLoad > 0) And isHorizontalShell Then
                 curveDirectionIsPositive = True
-                curves = modImportNew.CreateRevitFloorCurvesList(ZENLELIXAreaLoad.NumberCurvePoints, planeArea, ZENLELIXAreaLoad.CurvePointX, ZENLELIXAreaLoad.CurvePointY, ZENLELIXAreaLoad.CurvePointz, csiarcs, False, TextureRotationAngle, curveDirectionIsPositive)
+                curves = modImportNew.CreateRevitFloorCurvesList(ZENLELIXAreaLoad.NumberCurvePoints, planeArea, ZENLELIXAreaLoad.CurvePointX, ZENLELIXAreaLoad.CurvePointY, ZENLELIXAreaLoad.CurvePointz, csiarcs, False, minZ, curveDirectionIsPositive)
                 ' If that winding disagrees with the reference direction, z is negated again, so
                 ' the load keeps its sense relative to the loop.
                 If isHorizontalShell AndAlso IsPositiveDirection <> curveDirectionIsPositive Then

@@ -56,18 +56,18 @@ Partial Module modImport
                         Case 1
                             Dim testVector As XYZ = AutodeskModel.RevitLines(i).NodePoint1
 
-                            Dim columnTopElev As Double = 0.0
-                            Dim bottomColumnElev As Double = 0.0
+                            Dim bottomSpliceHeight As Double = 0.0
+                            Dim topSpliceHeight As Double = 0.0
                             ' Several analysis lines can form one physical column.
-                            ' GetPhysicalColumn returns their indices and fills the top and bottom
-                            ' elevations by reference, and one Revit column is created for the
+                            ' GetPhysicalColumn returns their indices and fills the bottom and top
+                            ' splice heights by reference, and one Revit column is created for the
                             ' whole group.
-                            Dim physicalColumnList As List(Of Integer) = AutodeskModel.GetPhysicalColumn(i, columnTopElev, bottomColumnElev)
+                            Dim physicalColumnList As List(Of Integer) = AutodeskModel.GetPhysicalColumn(i, bottomSpliceHeight, topSpliceHeight)
 
                             If physicalColumnList IsNot Nothing Then
                                 ' The result is keyed by the first line index i only, not by every
                                 ' line in the group.
-                                addedFrameToId(i) = AddOneZENLELIXFrameObject(AutodeskModel, physicalColumnList, columnTopElev, bottomColumnElev)
+                                addedFrameToId(i) = AddOneZENLELIXFrameObject(AutodeskModel, physicalColumnList, bottomSpliceHeight, topSpliceHeight)
                                 ' Advances by the number of lines in the group, so the counter can
                                 ' jump past a multiple of 25 and skip a DoEvents call.
                                 iCounter = iCounter + physicalColumnList.Count
@@ -135,21 +135,21 @@ Partial Module modImport
             Try
                 If AutodeskModel.RevitLines(i).LineType = 1 Then
                     If Not allMeshedNewObjects(i) Then
-                        Dim Expression1 As Integer() = New Integer(0) {}
+                        Dim meshedIndices As Integer() = New Integer(0) {}
                         If Not String.IsNullOrEmpty(AutodeskModel.RevitLines(i).GUIDS.RevitGUID) Then
-                            Expression1 = FindMeshedLines(AutodeskModel, AutodeskModel.RevitLines(i).GUIDS.RevitGUID)
+                            meshedIndices = FindMeshedLines(AutodeskModel, AutodeskModel.RevitLines(i).GUIDS.RevitGUID)
                         End If
                         ' FindMeshedLines results are read from index 1, so more than two entries
                         ' means at least two pieces (indices 1 and 2). The default one-slot array
                         ' always fails this test, so a line with no GUID adds nothing.
-                        If Expression1.Count > 2 Then
+                        If meshedIndices.Count > 2 Then
 
-                            For j = 1 To Expression1.Count - 1
+                            For j = 1 To meshedIndices.Count - 1
                                 ' Pieces share one GUID, so marking them stops the outer loop from
                                 ' building the same set again when it reaches them.
-                                allMeshedNewObjects(Expression1(j)) = True
+                                allMeshedNewObjects(meshedIndices(j)) = True
                                 Dim tempListOneElement As List(Of Integer) = New List(Of Integer)
-                                tempListOneElement.Add(Expression1(j))
+                                tempListOneElement.Add(meshedIndices(j))
                                 Dim newColumn As ElementId = AddOneZENLELIXFrameObject(AutodeskModel, tempListOneElement, 0.0, 0.0)
                                 If newColumn <> ElementId.InvalidElementId Then
                                     iCounter = iCounter + 1
@@ -196,17 +196,17 @@ Partial Module modImport
 
             If Not allMeshedNewObjects(i) Then
                 Try
-                    Dim Expression1 As Integer() = New Integer(0) {}
+                    Dim meshedIndices As Integer() = New Integer(0) {}
                     ' Walls use ID > 0 instead of a GUID test to decide whether to look for meshed
                     ' pieces.
                     If AutoDeskModel.RevitWalls(i).ID > 0 Then
-                        Expression1 = FindMeshedWalls(AutoDeskModel, AutoDeskModel.RevitWalls(i).GUIDS.RevitGUID)
+                        meshedIndices = FindMeshedWalls(AutoDeskModel, AutoDeskModel.RevitWalls(i).GUIDS.RevitGUID)
                     End If
                     ' Same rule as the lines: at least two pieces from index 1 on.
-                    If Expression1.Count > 2 Then
-                        For j = 1 To Expression1.Count - 1
-                            allMeshedNewObjects(Expression1(j)) = True
-                            Dim newWall As ElementId = modImportNew.AddOneCSIWall(AutoDeskModel, AutoDeskModel.RevitWalls(Expression1(j)), Nothing, Expression1(j))
+                    If meshedIndices.Count > 2 Then
+                        For j = 1 To meshedIndices.Count - 1
+                            allMeshedNewObjects(meshedIndices(j)) = True
+                            Dim newWall As ElementId = modImportNew.AddOneCSIWall(AutoDeskModel, AutoDeskModel.RevitWalls(meshedIndices(j)), Nothing, meshedIndices(j))
                             If newWall <> ElementId.InvalidElementId Then
                                 iCounter = iCounter + 1
                                 totalNewMembers = totalNewMembers + 1
@@ -248,16 +248,16 @@ Partial Module modImport
 
             If Not allMeshedNewObjects(i) Then
                 Try
-                    Dim Expression1 As Integer() = New Integer(0) {}
+                    Dim meshedIndices As Integer() = New Integer(0) {}
                     If AutodeskModel.RevitFloors(i).ID > 0 Then
-                        Expression1 = FindMeshedFloors(AutodeskModel, AutodeskModel.RevitFloors(i).GUIDS.RevitGUID)
+                        meshedIndices = FindMeshedFloors(AutodeskModel, AutodeskModel.RevitFloors(i).GUIDS.RevitGUID)
                     End If
 
                     ' Same rule as the lines: at least two pieces from index 1 on.
-                    If Expression1.Count > 2 Then
-                        For j = 1 To Expression1.Count - 1
-                            allMeshedNewObjects(Expression1(j)) = True
-                            Dim newFloor As ElementId = modImportNew.AddOneZENLELIXFloor(AutodeskModel, AutodeskModel.RevitFloors(Expression1(j)), Expression1(j), Nothing)
+                    If meshedIndices.Count > 2 Then
+                        For j = 1 To meshedIndices.Count - 1
+                            allMeshedNewObjects(meshedIndices(j)) = True
+                            Dim newFloor As ElementId = modImportNew.AddOneZENLELIXFloor(AutodeskModel, AutodeskModel.RevitFloors(meshedIndices(j)), meshedIndices(j), Nothing)
                             If newFloor <> ElementId.InvalidElementId Then
                                 iCounter = iCounter + 1
                                 totalNewMembers = totalNewMembers + 1
@@ -307,14 +307,14 @@ Partial Module modImport
                 If i1 = 2 Or i1 = 3 Then
 
                     If Not allMeshedNewObjects(i) Then
-                        Dim Expression1 As Integer() = New Integer(0) {}
+                        Dim meshedIndices As Integer() = New Integer(0) {}
                         If Not String.IsNullOrEmpty(AutodeskModel.RevitLines(i).GUIDS.RevitGUID) Then _
-                            Expression1 = FindMeshedLines(AutodeskModel, AutodeskModel.RevitLines(i).GUIDS.RevitGUID)
-                        If Expression1.Count > 2 Then
-                            For j = 1 To Expression1.Count - 1
-                                allMeshedNewObjects(Expression1(j)) = True
+                            meshedIndices = FindMeshedLines(AutodeskModel, AutodeskModel.RevitLines(i).GUIDS.RevitGUID)
+                        If meshedIndices.Count > 2 Then
+                            For j = 1 To meshedIndices.Count - 1
+                                allMeshedNewObjects(meshedIndices(j)) = True
                                 Dim tempListOneElement As List(Of Integer) = New List(Of Integer)()
-                                tempListOneElement.Add(Expression1(j))
+                                tempListOneElement.Add(meshedIndices(j))
                                 Dim newMember As ElementId = AddOneZENLELIXFrameObject(AutodeskModel, tempListOneElement, 0.0, 0.0)
                                 If newMember <> ElementId.InvalidElementId Then
                                     iCounter = iCounter + 1
@@ -353,7 +353,7 @@ Partial Module modImport
             Dim ETABSGuid As String = ""
             GetStringParameter(w, "ETABS GUID", ETABSGuid)
             Dim meshedZenleLixWall As Boolean = False
-            Dim iBridge As Integer = AutodeskModel.GetRevitWallIndex(w.Id.IntegerValue, w.UniqueId, ETABSGuid, meshedZenleLixWall)
+            Dim wallNo As Integer = AutodeskModel.GetRevitWallIndex(w.Id.IntegerValue, w.UniqueId, ETABSGuid, meshedZenleLixWall)
 
             Dim startPointOfRectangularZenleLixWall As XYZ, endPointOfRectangularZenleLixWall As XYZ
             Dim lowestArcId As Integer
@@ -373,7 +373,7 @@ Partial Module modImport
                 End If
             Else
                 If ImportGeometry Then
-                    If AutodeskModel.wasWallErased(iBridge, w.Id.IntegerValue, w.UniqueId, ETABSGuid) Then
+                    If AutodeskModel.wasWallErased(wallNo, w.Id.IntegerValue, w.UniqueId, ETABSGuid) Then
                         eraseIt = True
                         Return Nothing
                     End If
@@ -382,19 +382,19 @@ Partial Module modImport
 
             ' Zero means no matching analysis wall was found, so nothing is reported. This test
             ' comes after the erase test, so an erased wall can still be flagged with index 0.
-            If iBridge = 0 Then
+            If wallNo = 0 Then
                 Return Nothing
             End If
 
             ' A wall that is not meshed reports just its own index.
-            If returnList Is Nothing Then returnList = New List(Of Integer)({iBridge})
+            If returnList Is Nothing Then returnList = New List(Of Integer)({wallNo})
 
             'need to check to see if the wall moved in Revit or ETABS
             If ImportGeometry And Not meshedZenleLixWall Then
                 Try
-                    If AutodeskModel.RevitWalls(iBridge).isRectangularWall Then
-                        startPointOfRectangularZenleLixWall = AutodeskModel.RevitWalls(iBridge).rectangularWallStartPoint
-                        endPointOfRectangularZenleLixWall = AutodeskModel.RevitWalls(iBridge).rectangularWallEndPoint
+                    If AutodeskModel.RevitWalls(wallNo).isRectangularWall Then
+                        startPointOfRectangularZenleLixWall = AutodeskModel.RevitWalls(wallNo).rectangularWallStartPoint
+                        endPointOfRectangularZenleLixWall = AutodeskModel.RevitWalls(wallNo).rectangularWallEndPoint
                         Dim testLocation = w.Location
                         If TypeOf (testLocation) Is LocationCurve Then
                             Dim tLocation As LocationCurve = CType(testLocation, LocationCurve)
@@ -407,9 +407,9 @@ Partial Module modImport
                             End If
                         Else
                         End If
-                    ElseIf AutodeskModel.RevitWalls(iBridge).isArcWall Then
+                    ElseIf AutodeskModel.RevitWalls(wallNo).isArcWall Then
 
-                        lowestArcId = AutodeskModel.RevitWalls(iBridge).lowestArcNo
+                        lowestArcId = AutodeskModel.RevitWalls(wallNo).lowestArcNo
                         Dim testLocation = w.Location
                         If TypeOf (testLocation) Is LocationCurve Then
                             Dim tLocation As LocationCurve = CType(testLocation, LocationCurve)
@@ -422,7 +422,7 @@ Partial Module modImport
                             End If
                         Else
                         End If
-                    ElseIf AutodeskModel.RevitWalls(iBridge).isVerticalWall Then
+                    ElseIf AutodeskModel.RevitWalls(wallNo).isVerticalWall Then
                         'compare areas.
                         Try
                             ' A missing analytical model only warns here. wasAreaMoved still
@@ -432,7 +432,7 @@ Partial Module modImport
                             If pAnalyticalModel Is Nothing Then
                                 AddWarning("Analytical model not available", w.Id.IntegerValue, "Update Revit Wall location")
                             End If
-                            With AutodeskModel.RevitWalls(iBridge)
+                            With AutodeskModel.RevitWalls(wallNo)
                                 'check if we moved the wall
                                 Dim wasMoved As Boolean = wasAreaMoved(pAnalyticalModel, .NumberPoints,
                                                                        Nothing,
@@ -465,7 +465,7 @@ Partial Module modImport
             'get the sections from Revit and modify them
             If ImportDesigns Then
                 If Not meshedZenleLixWall Then
-                    UpdateWallThicknessAndSection(AutodeskModel, w, AutodeskModel.RevitWalls(iBridge), True)
+                    UpdateWallThicknessAndSection(AutodeskModel, w, AutodeskModel.RevitWalls(wallNo), True)
                 Else
                     ' A meshed wall takes its section from the wall chosen in MappedWalls, and
                     ' only when that index is above zero.
@@ -497,20 +497,20 @@ Partial Module modImport
         Dim wallId As ElementId
         Dim iMoving As Integer = 0
         For Each keyValue In wallsToMoveIds
-            Dim zenlelixWallId As Integer = keyValue.Key
-            wallId = New ElementId(zenlelixWallId)
-            Dim revitWallIndex As Integer = keyValue.Value
+            Dim revitWallId As Integer = keyValue.Key
+            wallId = New ElementId(revitWallId)
+            Dim zenlelixWallIndex As Integer = keyValue.Value
             ' Keys are Revit element id values; values are indices into RevitWalls. Index 0 or
             ' below is skipped without being added to wallsWontMove.
-            If revitWallIndex > 0 Then
-                If Not modImport.MoveRevitWall(wallId, AutodeskModel.RevitWalls(revitWallIndex), AutodeskModel.RevitArcs) Then
+            If zenlelixWallIndex > 0 Then
+                If Not modImport.MoveRevitWall(wallId, AutodeskModel.RevitWalls(zenlelixWallIndex), AutodeskModel.RevitArcs) Then
                     ' Walls that could not be moved are collected for the caller instead of
                     ' stopping the loop.
-                    wallsWontMove(zenlelixWallId) = revitWallIndex
+                    wallsWontMove(revitWallId) = zenlelixWallIndex
                 Else
                     Dim displace As XYZ = New XYZ
                     ' With no recorded displacement, the log shows a zero vector.
-                    If WallDisplacements.ContainsKey(zenlelixWallId) Then displace = WallDisplacements(zenlelixWallId)
+                    If WallDisplacements.ContainsKey(revitWallId) Then displace = WallDisplacements(revitWallId)
                     LogMove("Wall", wallId, displace)
                     iMoving = iMoving + 1
                     If sForm IsNot Nothing Then
@@ -585,21 +585,21 @@ Partial Module modImport
 
         Try
             Dim ETABSGuid As String = RetrieveOpeningETABSGuid(op)
-            Dim iBridge As Integer = AutodeskModel.GetRevitWallOpeningIndex(op.Id.IntegerValue, op.UniqueId, ETABSGuid)
+            Dim openingNo As Integer = AutodeskModel.GetRevitWallOpeningIndex(op.Id.IntegerValue, op.UniqueId, ETABSGuid)
 
             ' The erase test runs before the zero-index test, as it does for walls.
-            If AutodeskModel.wasWallErased(iBridge, op.Id.IntegerValue, op.UniqueId, ETABSGuid) Then
+            If AutodeskModel.wasWallErased(openingNo, op.Id.IntegerValue, op.UniqueId, ETABSGuid) Then
                 eraseIt = True
                 Return 0
             End If
 
-            If iBridge = 0 Then
+            If openingNo = 0 Then
                 Return 0
             End If
 
             'need to check to see if the Opening moved in Revit or ETABS
-            Dim startPointOfRectangularZenleLixWall As XYZ = AutodeskModel.RevitWalls(iBridge).rectangularWallStartPoint
-            Dim endPointOfRectangularZenleLixWall As XYZ = AutodeskModel.RevitWalls(iBridge).rectangularWallEndPoint
+            Dim startPointOfRectangularZenleLixWall As XYZ = AutodeskModel.RevitWalls(openingNo).rectangularWallStartPoint
+            Dim endPointOfRectangularZenleLixWall As XYZ = AutodeskModel.RevitWalls(openingNo).rectangularWallEndPoint
             Dim testLocation = op.Location
             If TypeOf (testLocation) Is LocationCurve Then
                 Dim tLocation As LocationCurve = CType(testLocation, LocationCurve)
@@ -626,7 +626,7 @@ Partial Module modImport
 
             End If
             ' The index is returned even when the opening stayed pinned and was not moved.
-            Return iBridge
+            Return openingNo
         Catch ex As Exception
             AddWarning(ex.Message, op.Id.IntegerValue, " move wall opening")
         End Try

@@ -522,8 +522,8 @@ Partial Module modImport
     ''' gives 0, because All is True on an empty sequence.
     ''' </summary>
     Private Function ComputeReleasesRevitType(ByVal someRel As List(Of Integer)) As Integer
-        Static idVerySoftPin As List(Of Integer) = New List(Of Integer) From {0, 0, 0, 1, 1, 1}
-        Static idSoftPin As List(Of Integer) = New List(Of Integer) From {0, 0, 0, 0, 1, 1}
+        Static pinnedReleases As List(Of Integer) = New List(Of Integer) From {0, 0, 0, 1, 1, 1}
+        Static bendingMomentReleases As List(Of Integer) = New List(Of Integer) From {0, 0, 0, 0, 1, 1}
 
         If EXRFileVersionNumber = 3 Then
             Return 0
@@ -532,10 +532,10 @@ Partial Module modImport
         If someRel.All(Function(chk) chk = 0) Then
             Return 0
         End If
-        If (someRel.SequenceEqual(idVerySoftPin)) Then
+        If (someRel.SequenceEqual(pinnedReleases)) Then
             Return 1
         End If
-        If (someRel.SequenceEqual(idSoftPin)) Then
+        If (someRel.SequenceEqual(bendingMomentReleases)) Then
             Return 2
         End If
         Return 3

@@ -180,7 +180,7 @@ Partial Module modImportNew
             ' step.
             If OpArea <= 0 OrElse Not floors.ContainsKey(OpArea) Then Return ElementId.InvalidElementId
 
-            Dim RevitNodeZ As CurveArray = pApplication.Application.Create.NewCurveArray, iNode As Integer, nnode As Integer
+            Dim openingCurves As CurveArray = pApplication.Application.Create.NewCurveArray, iNode As Integer, nnode As Integer
             Dim NewLineXYZ As XYZ, InitialXYZ As XYZ, aCurve As Curve
             ' The opening outline is flattened to the Z of its first point, and the last point
             ' closes back to the first.
@@ -197,12 +197,12 @@ Partial Module modImportNew
                 If Not ZenleLixXRevitGeom.SameDBXYZs(InitialXYZ, NewLineXYZ, 0.01) Then
                     '-- create the line bound
                     aCurve = Line.CreateBound(InitialXYZ, NewLineXYZ)
-                    RevitNodeZ.Append(aCurve)
+                    openingCurves.Append(aCurve)
                 End If
             Next iNode
             '-- create the opening by passing in the floor and the boundary.
             Dim HostFloor As Floor = TryCast(pApplication.ActiveUIDocument.Document.GetElement(floors(OpArea)), Floor)
-            Dim newOpening As Opening = pApplication.ActiveUIDocument.Document.Create.NewOpening(HostFloor, RevitNodeZ, True)
+            Dim newOpening As Opening = pApplication.ActiveUIDocument.Document.Create.NewOpening(HostFloor, openingCurves, True)
 
             '-- if successful
             If newOpening IsNot Nothing AndAlso Not String.IsNullOrEmpty(ZENLELIXFloor.GUIDS.ETABSGUID) Then
@@ -481,7 +481,7 @@ Partial Module modImportNew
 
     Private Function CreateRevitFloorSlope(ZENLELIXFloor As rvtFloors, ByRef angle As Double) As Line
         Dim a As Integer, b As Integer, c As Integer, d As Integer, FirstPoint As XYZ, SecondPoint As XYZ
-        Dim centerofpairmin As Double, centerOfpairMax As Double, maxarea As Double, minArea As Double, zmax As Double, zmin As Double
+        Dim centerofpairmin As Double, centerOfpairMax As Double, centerOfPairMaxY As Double, centerOfPairMinY As Double, zmax As Double, zmin As Double
         Dim counter As Integer, stpt As Double, y As Double, indices(ZENLELIXFloor.NumberPoints) As Integer
         stpt = ZENLELIXFloor.PointZ(1)
         For counter = 1 To ZENLELIXFloor.NumberPoints
@@ -498,22 +498,22 @@ Partial Module modImportNew
         d = indices(ZENLELIXFloor.NumberPoints)
         centerofpairmin = 0.5 * (ZENLELIXFloor.X(a) + ZENLELIXFloor.X(b))
         centerOfpairMax = 0.5 * (ZENLELIXFloor.X(c) + ZENLELIXFloor.X(d))
-        minArea = 0.5 * (ZENLELIXFloor.PointY(a) + ZENLELIXFloor.PointY(b))
-        maxarea = 0.5 * (ZENLELIXFloor.PointY(c) + ZENLELIXFloor.PointY(d))
+        centerOfPairMinY = 0.5 * (ZENLELIXFloor.PointY(a) + ZENLELIXFloor.PointY(b))
+        centerOfPairMaxY = 0.5 * (ZENLELIXFloor.PointY(c) + ZENLELIXFloor.PointY(d))
         zmin = 0.5 * (ZENLELIXFloor.PointZ(a) + ZENLELIXFloor.PointZ(b))
         zmax = 0.5 * (ZENLELIXFloor.PointZ(c) + ZENLELIXFloor.PointZ(d))
         ' This is the plan distance between the low-pair and high-pair midpoints. For example, low
         ' points (0,0) and (0,10) at Z 0 and high points (8,0) and (8,10) at Z 2 give midpoints
         ' (0,5) and (8,5), a run of 8, a rise of 2, and an angle of atan(0.25), about 0.245 rad.
-        y = Math.Sqrt((centerOfpairMax - centerofpairmin) ^ 2 + (maxarea - minArea) ^ 2)
+        y = Math.Sqrt((centerOfpairMax - centerofpairmin) ^ 2 + (centerOfPairMaxY - centerOfPairMinY) ^ 2)
         ' Run and rise are never negative because the points are sorted by Z, so the result always
         ' lies between 0 and PI/2. A zero run gives PI/2.
         angle = CalCulateAngle(y, zmax - zmin)
         ' Both arrow ends sit at the lowest Z of the area, so the arrow is horizontal. If the two
         ' midpoints coincide in plan, Line.CreateBound throws and the caller reports the slab as a
         ' warning.
-        FirstPoint = New XYZ(centerofpairmin, minArea, stpt)
-        SecondPoint = New XYZ(centerOfpairMax, maxarea, stpt)
+        FirstPoint = New XYZ(centerofpairmin, centerOfPairMinY, stpt)
+        SecondPoint = New XYZ(centerOfpairMax, centerOfPairMaxY, stpt)
         CreateRevitFloorSlope = Line.CreateBound(FirstPoint, SecondPoint)
     End Function
 

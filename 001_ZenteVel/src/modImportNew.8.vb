@@ -365,13 +365,13 @@ Partial Module modImportNew
 
                 Select Case AutodeskModel.RevitLines(ln).LineType
                     Case eFRAME.Column
-                        Dim angDeg As Double = 0.0
-                        Dim ecc As Double = 0.0
-                        Dim linesConnected As List(Of Integer) = AutodeskModel.GetPhysicalColumn(ln, angDeg, ecc)
+                        Dim bottomSpliceHeight As Double = 0.0
+                        Dim topSpliceHeight As Double = 0.0
+                        Dim linesConnected As List(Of Integer) = AutodeskModel.GetPhysicalColumn(ln, bottomSpliceHeight, topSpliceHeight)
                         ' Nothing means no column is placed for this line. A placed column is
                         ' keyed by ln even when GetPhysicalColumn returns several connected lines.
                         If (linesConnected Is Nothing) Then Continue For
-                        Dim rID As ElementId = AddOneZENLELIXFrameObject(AutodeskModel, linesConnected, angDeg, ecc)
+                        Dim rID As ElementId = AddOneZENLELIXFrameObject(AutodeskModel, linesConnected, bottomSpliceHeight, topSpliceHeight)
                         frameLines(ln) = rID
 
                     Case eFRAME.Beam, eFRAME.Brace
@@ -410,17 +410,17 @@ Partial Module modImportNew
                     Continue For
                 End Try
                 If (newModel Is Nothing) Then Continue For
-                Dim joinedAtEnd As Boolean = False
-                Dim locpt As XYZ = New XYZ(0, 0, 0)
+                Dim reversed As Boolean = False
+                Dim displacement As XYZ = New XYZ(0, 0, 0)
                 ' Releases and offsets change only when SameFrameModelLocation accepts the placed
-                ' member for line ln. The same joinedAtEnd value is passed to both updates.
+                ' member for line ln. The same reversed value is passed to both updates.
                 If SameFrameModelLocation(AutodeskModel, ln, ln, _
-                                          0, 0, newModel, joinedAtEnd, locpt) Then
+                                          0, 0, newModel, reversed, displacement) Then
 
                     UpdateOneFrameEndReleases(AutodeskModel.RevitLines(ln), _
-                                              joinedAtEnd, newInstance, False)
+                                              reversed, newInstance, False)
                     UpdateOneFrameEndOffsets(AutodeskModel.RevitLines(ln), AutodeskModel.RevitLines(ln), _
-                                             joinedAtEnd, joinedAtEnd, newInstance)
+                                             reversed, reversed, newInstance)
 
                 End If
 

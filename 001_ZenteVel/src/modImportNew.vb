@@ -399,13 +399,13 @@ Partial Module modImportNew
         AvailabledeckProfilesMap.Clear()
         Dim revitFamiliesList As List(Of Family) = RevitDBUtils.GetFamiliesOfCat(BuiltInCategory.OST_ProfileFamilies)
 
-        Dim hasNonComposite As Boolean = False
+        Dim hasFormDeckComposite As Boolean = False
         Dim hasComposite As Boolean = False
         For Each fam As Family In revitFamiliesList
             If fam Is Nothing Then Continue For
             Dim name As String = fam.Name
             If String.Compare(name, "Form Deck_Composite", True) = 0 Then
-                hasNonComposite = True
+                hasFormDeckComposite = True
                 hasComposite = True
                 Exit For
             ElseIf name.IndexOf("Composite", StringComparison.CurrentCultureIgnoreCase) <> -1 Then
@@ -415,7 +415,7 @@ Partial Module modImportNew
         For Each fam As Family In revitFamiliesList
             If fam Is Nothing Then Continue For
             Dim name As String = fam.Name
-            If hasNonComposite AndAlso String.Compare(name, "Form Deck_Composite", True) <> 0 Then Continue For
+            If hasFormDeckComposite AndAlso String.Compare(name, "Form Deck_Composite", True) <> 0 Then Continue For
             Dim isComposite As Boolean = name.IndexOf("Composite", StringComparison.CurrentCultureIgnoreCase) <> -1 AndAlso
                                          name.IndexOf("Non", StringComparison.CurrentCultureIgnoreCase) = -1
             If hasComposite AndAlso Not isComposite Then Continue For
