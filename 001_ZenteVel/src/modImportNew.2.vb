@@ -311,20 +311,20 @@ Partial Friend Module modImportNew
     Private Function IsReimportedRevitTrussMember(revitUniqueId As String) As Boolean
         If String.IsNullOrEmpty(revitUniqueId) Then Return False
 
-        Dim eltId As Element = pApplication.ActiveUIDocument.Document.GetElement(revitUniqueId)
-        If eltId Is Nothing Then Return False
+        Dim elt As Element = pApplication.ActiveUIDocument.Document.GetElement(revitUniqueId)
+        If elt Is Nothing Then Return False
 
-        Return IsATrussMember(eltId.Id)
+        Return IsATrussMember(elt.Id)
 
     End Function
 
     Private Function IsReimportedRevitPrecastBeamSlab(AutodeskModel As modVer3.S_AutoDeskModel, revitUniqueId As String) As Boolean
         If String.IsNullOrEmpty(revitUniqueId) OrElse Not AutodeskModel.rvtFloorsUniqueIdsToIndices.ContainsKey(revitUniqueId) Then Return False
 
-        Dim eltId As Element = pApplication.ActiveUIDocument.Document.GetElement(revitUniqueId)
-        If eltId Is Nothing Then Return False
+        Dim elt As Element = pApplication.ActiveUIDocument.Document.GetElement(revitUniqueId)
+        If elt Is Nothing Then Return False
 
-        Dim Categ As Category = eltId.Category
+        Dim Categ As Category = elt.Category
         If Categ Is Nothing Then Return False
 
         ' A category is compared through its integer id against the built-in structural framing
@@ -333,25 +333,25 @@ Partial Friend Module modImportNew
     End Function
 
     Private Function AddParametricTypeToAvailableTypes(familyName As String, zenlelixSectionName As String, lt As Integer, availabletypes As SortedDictionary(Of String, SortedSet(Of String))) As Boolean
-        Dim behind As String
+        Dim familyFilePath As String
         ' A family already known in the project is not loaded again; its type set is simply
         ' extended.
         If Not availabletypes.ContainsKey(familyName) Then
             'check whether family has already been loaded (revit project)
-            behind = Nothing
+            familyFilePath = Nothing
             ' Line type 1 uses column files, 2 and 3 use framing files. Any other value, or a
-            ' family with no registered file, leaves behind as Nothing.
+            ' family with no registered file, leaves familyFilePath as Nothing.
             If lt = 1 Then
                 If ColumnFamilyFilenames.ContainsKey(familyName) Then
-                    behind = ColumnFamilyFilenames(familyName)
+                    familyFilePath = ColumnFamilyFilenames(familyName)
                 End If
             ElseIf lt = 2 Or lt = 3 Then
                 If FramingFamilyFilenames.ContainsKey(familyName) Then
-                    behind = FramingFamilyFilenames(familyName)
+                    familyFilePath = FramingFamilyFilenames(familyName)
                 End If
             End If
 
-            Dim typesset As SortedSet(Of String) = LoadEntireFamilyAndGetTypes(behind)
+            Dim typesset As SortedSet(Of String) = LoadEntireFamilyAndGetTypes(familyFilePath)
 
             ' When no type set comes back, the family is not added and the caller stores an empty
             ' pair.
@@ -384,9 +384,9 @@ Partial Friend Module modImportNew
 
     Private Function GetFamilyFromSectionName(availabletypes As SortedDictionary(Of String, SortedSet(Of String)),
                                     selectedName As String, exact As Boolean, ByRef actualName As String) As String
-        Dim typeName As String
+        Dim familyName As String
         For Each kvp As KeyValuePair(Of String, SortedSet(Of String)) In availabletypes
-            typeName = kvp.Key
+            familyName = kvp.Key
             Dim typeset As SortedSet(Of String) = kvp.Value
 
             ' Families are scanned in sorted key order and types in sorted order, so the first
@@ -395,8 +395,8 @@ Partial Friend Module modImportNew
                 If exact Then
                     If String.Compare(typeset.ElementAtOrDefault(cnt), selectedName, True) = 0 Then
                         actualName = typeset.ElementAtOrDefault(cnt)
-                        Return typeName
-                    ElseIf selectedName.Length > 2 AndAlso selectedName.Substring(0, 2) = "UB" AndAlso typeset.ElementAtOrDefault(cnt).Contains("UB") Then  ' Bug 599 when designating a UB ZenleLix Section to be imported as an Australian UB Revit Section, read the Revit name with UB at the end
+                        Return familyName
+                    ElseIf selectedName.Length > 2 AndAlso selectedName.Substring(0, 2) = "UB" AndAlso typeset.ElementAtOrDefault(cnt).Contains("UB") Then  ' When designating a UB ZenleLix Section to be imported as an Australian UB Revit Section, read the Revit name with UB at the end
                         ' A section name starting with "UB" is matched against a type with "UB"
                         ' moved to the end, so "UB310x40.4" looks for "310x40.4UB", ignoring case.
                         ' Names of two characters or fewer never take this path.
@@ -405,12 +405,12 @@ Partial Friend Module modImportNew
                         ' just moves on to the next type in the same family.
                         If String.Compare(typeset.ElementAtOrDefault(cnt), revitSectionName, True) <> 0 Then Continue For
                         actualName = typeset.ElementAtOrDefault(cnt)
-                        Return typeName
+                        Return familyName
                     ElseIf selectedName.Length > 2 AndAlso selectedName.Substring(0, 2) = "UC" AndAlso typeset.ElementAtOrDefault(cnt).Contains("UC") Then
                         Dim revitSectionName As String = selectedName.Substring(2) & "UC"
                         If String.Compare(typeset.ElementAtOrDefault(cnt), revitSectionName, True) = 0 Then
                             actualName = typeset.ElementAtOrDefault(cnt)
-                            Return typeName
+                            Return familyName
                         End If
                     End If
                 Else
@@ -418,7 +418,7 @@ Partial Friend Module modImportNew
                     ' a whole name, not the closest one.
                     If RevitSectionNameContainsETABSName(typeset.ElementAtOrDefault(cnt), selectedName) Then
                         actualName = typeset.ElementAtOrDefault(cnt)
-                        Return typeName
+                        Return familyName
                     End If
 
                 End If
@@ -555,7 +555,7 @@ Partial Friend Module modImportNew
         matName = AutoDeskModel.RevitMaterials(matNo).MaterialName
         If String.IsNullOrEmpty(matName) OrElse m_materialsMap.ContainsKey(matName) = False Then Return RevitMaterialId
 
-        Return DirectCast(m_materialsMap(matName), Element).Id
+        Return m_materialsMap(matName).Id
     End Function
 
 End Module
