@@ -352,9 +352,9 @@ Partial Module modImport
                     Return listMeshIndices
                 End If
 
-                ' In VB a Nothing string compares equal to "", so a missing or non-string GUID is
-                ' never written.
-                If Not wasMeshed AndAlso TryCast(AutodeskModel.RevitLines(LineNo).GUIDS.ETABSGUID, String) <> "" Then
+                ' In VB a Nothing string compares equal to "", so a missing GUID is never
+                ' written.
+                If Not wasMeshed AndAlso AutodeskModel.RevitLines(LineNo).GUIDS.ETABSGUID <> "" Then
 
                     RevitDBUtils.AssignSharedParameter2(anElement, "ETABS GUID", AutodeskModel.RevitLines(LineNo).GUIDS.ETABSGUID)
                 End If

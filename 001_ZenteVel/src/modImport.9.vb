@@ -518,8 +518,7 @@ Partial Module modImport
 
             ' The GUID is written only when present. The brace path writes it unconditionally.
             If Not String.IsNullOrEmpty(ZenlelixLine.GUIDS.ETABSGUID) Then
-                Dim s As String = "ETABS GUID"
-                RevitDBUtils.AssignSharedParameter2(famInstance, s, ZenlelixLine.GUIDS.ETABSGUID)
+                RevitDBUtils.AssignSharedParameter2(famInstance, "ETABS GUID", ZenlelixLine.GUIDS.ETABSGUID)
             End If
 
             RevitDBUtils.AssignSharedParameter2(famInstance, "SAP2000 Name", ZenlelixLine.Name)
@@ -574,8 +573,7 @@ Partial Module modImport
 
             SetFamilyInstanceMaterial(famInstance, matName, False)
 
-            Dim s As String = "ETABS GUID"
-            RevitDBUtils.AssignSharedParameter2(famInstance, s, csiline.GUIDS.ETABSGUID)
+            RevitDBUtils.AssignSharedParameter2(famInstance, "ETABS GUID", csiline.GUIDS.ETABSGUID)
             RevitDBUtils.AssignSharedParameter2(famInstance, "SAP2000 Name", csiline.Name)
 
             ''update cardinal point and offsets
