@@ -488,9 +488,9 @@ Module ZenleLixXRevitGeom
       Inherits Generic.Comparer(Of Double)
 
       Public Overrides Function Compare(ByVal gr1 As Double, ByVal gr2 As Double) As Integer
-         If gr1 < gr2 - 210152.2204724409 Then
+         If gr1 < gr2 - AbsMatPropTolerance Then
             Return -1
-         ElseIf gr1 > gr2 + 210152.2204724409 Then
+         ElseIf gr1 > gr2 + AbsMatPropTolerance Then
             Return 1
          Else
             Return 0

@@ -628,32 +628,31 @@ Partial Module modExport
                 outMaterial.MaterialType = 0
         End Select
         outMaterial.Behaviour = structuralAsset.Behavior
-        ' Moduli and stresses share the factor 0.334554 in both export paths, so change it in both
-        ' places together.
-        outMaterial.YoungsModulus(1) = structuralAsset.YoungModulus.X * 0.334554
-        outMaterial.YoungsModulus(2) = structuralAsset.YoungModulus.Y * 0.334554
-        outMaterial.YoungsModulus(3) = structuralAsset.YoungModulus.Z * 0.334554
+        ' Moduli and stresses share the factor ToMetricStress in both export paths.
+        outMaterial.YoungsModulus(1) = structuralAsset.YoungModulus.X * ToMetricStress
+        outMaterial.YoungsModulus(2) = structuralAsset.YoungModulus.Y * ToMetricStress
+        outMaterial.YoungsModulus(3) = structuralAsset.YoungModulus.Z * ToMetricStress
         outMaterial.PoissonModulus(1) = structuralAsset.PoissonRatio.X
         outMaterial.PoissonModulus(2) = structuralAsset.PoissonRatio.Y
         outMaterial.PoissonModulus(3) = structuralAsset.PoissonRatio.Z
-        outMaterial.ShearModulus(1) = structuralAsset.ShearModulus.X * 0.334554
-        outMaterial.ShearModulus(2) = structuralAsset.ShearModulus.Y * 0.334554
-        outMaterial.ShearModulus(3) = structuralAsset.ShearModulus.Z * 0.334554
+        outMaterial.ShearModulus(1) = structuralAsset.ShearModulus.X * ToMetricStress
+        outMaterial.ShearModulus(2) = structuralAsset.ShearModulus.Y * ToMetricStress
+        outMaterial.ShearModulus(3) = structuralAsset.ShearModulus.Z * ToMetricStress
         outMaterial.ThermalExpCoeff(1) = structuralAsset.ThermalExpansionCoefficient.X * 5 / 9
         outMaterial.ThermalExpCoeff(2) = structuralAsset.ThermalExpansionCoefficient.Y * 5 / 9
         outMaterial.ThermalExpCoeff(3) = structuralAsset.ThermalExpansionCoefficient.Z * 5 / 9
-        outMaterial.UnitWeight = structuralAsset.Density * 0.010764 * 32.174
+        outMaterial.UnitWeight = structuralAsset.Density * ToMetricUnitWeight * GravityAcceleration
         outMaterial.DampingRatio = structuralAsset.DampingRatio
 
         If materialType = StructuralAssetClass.Concrete Then
-            outMaterial.BendingReinforcement = structuralAsset.ConcreteBendingReinforcement * 0.334554
-            outMaterial.ShearReinforcement = structuralAsset.ConcreteShearReinforcement * 0.334554
-            outMaterial.ConcreteCompression = structuralAsset.ConcreteCompression * 0.334554
+            outMaterial.BendingReinforcement = structuralAsset.ConcreteBendingReinforcement * ToMetricStress
+            outMaterial.ShearReinforcement = structuralAsset.ConcreteShearReinforcement * ToMetricStress
+            outMaterial.ConcreteCompression = structuralAsset.ConcreteCompression * ToMetricStress
             outMaterial.ConcreteLightWeight = structuralAsset.Lightweight
             outMaterial.ConcreteShearStrengthReduction = structuralAsset.ConcreteShearStrengthReduction
         ElseIf materialType = StructuralAssetClass.Metal Or materialType = StructuralAssetClass.Generic Then
-            outMaterial.SteelMinimumYieldStress = structuralAsset.MinimumYieldStress * 0.334554
-            outMaterial.SteelMinimumTensileStrength = structuralAsset.MinimumTensileStrength * 0.334554
+            outMaterial.SteelMinimumYieldStress = structuralAsset.MinimumYieldStress * ToMetricStress
+            outMaterial.SteelMinimumTensileStrength = structuralAsset.MinimumTensileStrength * ToMetricStress
             If materialType = StructuralAssetClass.Metal Then
                 outMaterial.SteelReductionFactor = structuralAsset.MetalReductionFactor
                 outMaterial.ResistanceCalcStrength = structuralAsset.MetalResistanceCalculationStrength
@@ -688,7 +687,7 @@ Partial Module modExport
         ' Behaviour 0 is treated as isotropic: one value is read and copied to all three
         ' directions.
         If outMaterial.Behaviour = 0 Then ' isotropic
-            SetDoubleFromParameter(outMaterial.YoungsModulus(1), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MODULUS_OF_ELASTICITY), 0.334554)
+            SetDoubleFromParameter(outMaterial.YoungsModulus(1), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MODULUS_OF_ELASTICITY), ToMetricStress)
             outMaterial.YoungsModulus(2) = outMaterial.YoungsModulus(1)
             outMaterial.YoungsModulus(3) = outMaterial.YoungsModulus(1)
 
@@ -696,7 +695,7 @@ Partial Module modExport
             outMaterial.PoissonModulus(2) = outMaterial.PoissonModulus(1)
             outMaterial.PoissonModulus(3) = outMaterial.PoissonModulus(1)
 
-            SetDoubleFromParameter(outMaterial.ShearModulus(1), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_SHEAR_MODULUS_PARAM_PLACEHOLDER), 0.334554)
+            SetDoubleFromParameter(outMaterial.ShearModulus(1), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_SHEAR_MODULUS_PARAM_PLACEHOLDER), ToMetricStress)
             outMaterial.ShearModulus(2) = outMaterial.ShearModulus(1)
             outMaterial.ShearModulus(3) = outMaterial.ShearModulus(1)
 
@@ -704,47 +703,47 @@ Partial Module modExport
             outMaterial.ThermalExpCoeff(2) = outMaterial.ThermalExpCoeff(1)
             outMaterial.ThermalExpCoeff(3) = outMaterial.ThermalExpCoeff(1)
         Else ' or orthotropic - avoid exception caused by change in orthoropic  parameters from Revit 2012/2013   
-            SetDoubleFromParameter(outMaterial.YoungsModulus(1), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MODULUS_OF_ELASTICITY_X), 0.334554)
-            SetDoubleFromParameter(outMaterial.YoungsModulus(2), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MODULUS_OF_ELASTICITY_Y), 0.334554)
-            SetDoubleFromParameter(outMaterial.YoungsModulus(3), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MODULUS_OF_ELASTICITY_Z), 0.334554)
+            SetDoubleFromParameter(outMaterial.YoungsModulus(1), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MODULUS_OF_ELASTICITY_X), ToMetricStress)
+            SetDoubleFromParameter(outMaterial.YoungsModulus(2), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MODULUS_OF_ELASTICITY_Y), ToMetricStress)
+            SetDoubleFromParameter(outMaterial.YoungsModulus(3), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MODULUS_OF_ELASTICITY_Z), ToMetricStress)
 
             SetDoubleFromParameter(outMaterial.PoissonModulus(1), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_POISSONS_RATIO_X), 1)
             SetDoubleFromParameter(outMaterial.PoissonModulus(2), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_POISSONS_RATIO_Y), 1)
             SetDoubleFromParameter(outMaterial.PoissonModulus(3), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_POISSONS_RATIO_Z), 1)
 
-            SetDoubleFromParameter(outMaterial.ShearModulus(1), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_SHEAR_MODULUS_X_PARAM_PLACEHOLDER), 0.334554)
-            SetDoubleFromParameter(outMaterial.ShearModulus(2), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_SHEAR_MODULUS_Y_PARAM_PLACEHOLDER), 0.334554)
-            SetDoubleFromParameter(outMaterial.ShearModulus(3), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_SHEAR_MODULUS_Z_PARAM_PLACEHOLDER), 0.334554)
+            SetDoubleFromParameter(outMaterial.ShearModulus(1), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_SHEAR_MODULUS_X_PARAM_PLACEHOLDER), ToMetricStress)
+            SetDoubleFromParameter(outMaterial.ShearModulus(2), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_SHEAR_MODULUS_Y_PARAM_PLACEHOLDER), ToMetricStress)
+            SetDoubleFromParameter(outMaterial.ShearModulus(3), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_SHEAR_MODULUS_Z_PARAM_PLACEHOLDER), ToMetricStress)
 
             SetDoubleFromParameter(outMaterial.ThermalExpCoeff(1), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_THERMAL_EXPANSION_COEFF_X), 5 / 9)
             SetDoubleFromParameter(outMaterial.ThermalExpCoeff(2), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_THERMAL_EXPANSION_COEFF_Y), 5 / 9)
             SetDoubleFromParameter(outMaterial.ThermalExpCoeff(3), inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_THERMAL_EXPANSION_COEFF_Z), 5 / 9)
         End If
 
-        SetDoubleFromParameter(outMaterial.UnitWeight, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_UNIT_WEIGHT), 0.010764)
+        SetDoubleFromParameter(outMaterial.UnitWeight, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_UNIT_WEIGHT), ToMetricUnitWeight)
         SetDoubleFromParameter(outMaterial.DampingRatio, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_DAMPING_RATIO), 1)
 
 
         If inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_CONCRETE_COMPRESSION) IsNot Nothing Then
-            SetDoubleFromParameter(outMaterial.BendingReinforcement, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_CONCRETE_COMPRESSION), 0.334554)
+            SetDoubleFromParameter(outMaterial.BendingReinforcement, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_CONCRETE_COMPRESSION), ToMetricStress)
         End If
         If inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MINIMUM_REINFORCEMENT) IsNot Nothing Then
-            SetDoubleFromParameter(outMaterial.ShearReinforcement, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MINIMUM_REINFORCEMENT), 0.334554)
+            SetDoubleFromParameter(outMaterial.ShearReinforcement, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MINIMUM_REINFORCEMENT), ToMetricStress)
         End If
         If inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_METAL_RESISTANCE_CALCULATION_STRENGTH) IsNot Nothing Then
             SetDoubleFromParameter(outMaterial.ResistanceCalcStrength, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_METAL_RESISTANCE_CALCULATION_STRENGTH), 1)
         End If
 
         'Other material properties parameters
-        SetDoubleFromParameter(outMaterial.ConcreteCompression, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_COMPRESSION_RESISTANCE), 0.334554)
+        SetDoubleFromParameter(outMaterial.ConcreteCompression, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_COMPRESSION_RESISTANCE), ToMetricStress)
         ' Starts at 0 so an absent or unreadable parameter gives 0 rather than a leftover value.
         Dim lj As Integer = 0 ' don't assume
         SetIntegerFromParameter(lj, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_LIGHT_WEIGHT))
         outMaterial.ConcreteLightWeight = lj
 
         SetDoubleFromParameter(outMaterial.ConcreteShearStrengthReduction, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_SHEAR_STRENGTH_REDUCTION), 1)
-        SetDoubleFromParameter(outMaterial.SteelMinimumYieldStress, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MINIMUM_YIELD_STRESS), 0.334554)
-        SetDoubleFromParameter(outMaterial.SteelMinimumTensileStrength, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MINIMUM_TENSILE_STRENGTH), 0.334554)
+        SetDoubleFromParameter(outMaterial.SteelMinimumYieldStress, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MINIMUM_YIELD_STRESS), ToMetricStress)
+        SetDoubleFromParameter(outMaterial.SteelMinimumTensileStrength, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MINIMUM_TENSILE_STRENGTH), ToMetricStress)
         SetDoubleFromParameter(outMaterial.SteelReductionFactor, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_REDUCTION_FACTOR), 0.334554)
         Exit Sub
     End Sub ' ExportOneMaterialFromRevitMaterialParameters

@@ -70,7 +70,7 @@ Partial Friend Module modImportNew
                             Try
                                 ' The same divisor is applied when the stresses are written to the
                                 ' asset, so grade keys must be on that scale to match.
-                                Dim grade As Double = AutodeskModel.RevitMaterials(im).ConcreteCompression / 0.334554
+                                Dim grade As Double = AutodeskModel.RevitMaterials(im).ConcreteCompression / ToMetricStress
                                 If m_concreteMaterialsByGradeMap.ContainsKey(grade) Then
                                     matstrass = m_concreteMaterialsByGradeMap(grade)
                                 End If
@@ -80,7 +80,7 @@ Partial Friend Module modImportNew
                         Case 2
                             If Not defaultSteelMaterial Is Nothing Then matstrass = defaultSteelMaterial
                             Try
-                                Dim grade As Double = AutodeskModel.RevitMaterials(im).SteelMinimumYieldStress / 0.334554
+                                Dim grade As Double = AutodeskModel.RevitMaterials(im).SteelMinimumYieldStress / ToMetricStress
                                 If m_steelMaterialsByGradeMap.ContainsKey(grade) Then
                                     matstrass = m_steelMaterialsByGradeMap(grade)
                                 End If
@@ -91,7 +91,7 @@ Partial Friend Module modImportNew
                             If Not defaultOtherMaterial Is Nothing Then
                                 matstrass = defaultOtherMaterial
                                 Try
-                                    Dim grade As Double = AutodeskModel.RevitMaterials(im).YoungsModulus(1) / 0.334554
+                                    Dim grade As Double = AutodeskModel.RevitMaterials(im).YoungsModulus(1) / ToMetricStress
                                     If m_otherMaterialsByEMap.ContainsKey(grade) Then
                                         matstrass = m_otherMaterialsByEMap(grade)
                                     End If
@@ -103,7 +103,7 @@ Partial Friend Module modImportNew
                             If Not defaultWoodMaterial Is Nothing Then
                                 matstrass = defaultWoodMaterial
                                 Try
-                                    Dim grade As Double = AutodeskModel.RevitMaterials(im).YoungsModulus(1) / 0.334554
+                                    Dim grade As Double = AutodeskModel.RevitMaterials(im).YoungsModulus(1) / ToMetricStress
                                     If m_woodMaterialsByEMap.ContainsKey(grade) Then
                                         matstrass = m_woodMaterialsByEMap(grade)
                                     End If
@@ -261,11 +261,11 @@ Partial Friend Module modImportNew
             ' When tt is 0, only the first component of each property is written, through the
             ' numeric parameter ids. Any other value writes all three directional components.
             If tt = 0 Then
-                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(CType(-1140401, BuiltInParameter)), ZENLELIXMaterial.YoungsModulus(1) / 0.334554, kNcm2, youngChanged)
+                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(CType(-1140401, BuiltInParameter)), ZENLELIXMaterial.YoungsModulus(1) / ToMetricStress, kNcm2, youngChanged)
             Else
-                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_YOUNG_MOD1), ZENLELIXMaterial.YoungsModulus(1) / 0.334554, kNcm2, youngChanged)
-                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_YOUNG_MOD2), ZENLELIXMaterial.YoungsModulus(2) / 0.334554, kNcm2, otherChanged)
-                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_YOUNG_MOD3), ZENLELIXMaterial.YoungsModulus(3) / 0.334554, kNcm2, otherChanged)
+                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_YOUNG_MOD1), ZENLELIXMaterial.YoungsModulus(1) / ToMetricStress, kNcm2, youngChanged)
+                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_YOUNG_MOD2), ZENLELIXMaterial.YoungsModulus(2) / ToMetricStress, kNcm2, otherChanged)
+                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_YOUNG_MOD3), ZENLELIXMaterial.YoungsModulus(3) / ToMetricStress, kNcm2, otherChanged)
             End If
             Dim KNcm2B As Double = 0.001
             If tt = 0 Then
@@ -277,13 +277,13 @@ Partial Friend Module modImportNew
             End If
             ' This factor is exactly one tenth of kNcm2. Shear, compression, yield and tensile
             ' values all share it.
-            Dim kNcm3 As Double = 210152.2204724409
+            Dim kNcm3 As Double = AbsMatPropTolerance
             If tt = 0 Then
-                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(CType(-1140413, BuiltInParameter)), ZENLELIXMaterial.ShearModulus(1) / 0.334554, kNcm3, shearChanged)
+                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(CType(-1140413, BuiltInParameter)), ZENLELIXMaterial.ShearModulus(1) / ToMetricStress, kNcm3, shearChanged)
             Else
-                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_SHEAR_MOD1), ZENLELIXMaterial.ShearModulus(1) / 0.334554, kNcm3, shearChanged)
-                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_SHEAR_MOD2), ZENLELIXMaterial.ShearModulus(2) / 0.334554, kNcm3, otherChanged)
-                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_SHEAR_MOD3), ZENLELIXMaterial.ShearModulus(3) / 0.334554, kNcm3, otherChanged)
+                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_SHEAR_MOD1), ZENLELIXMaterial.ShearModulus(1) / ToMetricStress, kNcm3, shearChanged)
+                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_SHEAR_MOD2), ZENLELIXMaterial.ShearModulus(2) / ToMetricStress, kNcm3, otherChanged)
+                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_SHEAR_MOD3), ZENLELIXMaterial.ShearModulus(3) / ToMetricStress, kNcm3, otherChanged)
             End If
             ' The factor scales with the first coefficient and is capped at 1. For a coefficient
             ' of 1.0E-5, the written value is 1.8E-5 and kNcm4 is 1.8E-9.
@@ -298,17 +298,17 @@ Partial Friend Module modImportNew
 
             Dim kNcm5 As Double = 14.593904199475062
             ' Unit weight uses its own divisor, not the one used for the stresses.
-            RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_UNIT_WEIGHT), ZENLELIXMaterial.UnitWeight / 0.010764, kNcm5, unitWeightChanged)
+            RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_UNIT_WEIGHT), ZENLELIXMaterial.UnitWeight / ToMetricUnitWeight, kNcm5, unitWeightChanged)
 
             ' Compression, light weight and shear reduction are written only for concrete. Yield
             ' and tensile strength are written only for metal.
             If ctpe = StructuralAssetClass.Concrete Then
-                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_CONCRETE_COMPRESSION), ZENLELIXMaterial.ConcreteCompression / 0.334554, kNcm3, compressionChanged)
+                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_CONCRETE_COMPRESSION), ZENLELIXMaterial.ConcreteCompression / ToMetricStress, kNcm3, compressionChanged)
                 RevitDBUtils.SetIntParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_LIGHT_WEIGHT), CInt(ZENLELIXMaterial.ConcreteLightWeight), lightWeightChanged)
                 RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_SHEAR_STRENGTH_REDUCTION), ZENLELIXMaterial.ConcreteShearStrengthReduction, KNcm2B, shearReductionChanged)
             ElseIf ctpe = StructuralAssetClass.Metal Then
-                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_MINIMUM_YIELD_STRESS), ZENLELIXMaterial.SteelMinimumYieldStress / 0.334554, kNcm3, yieldChanged)
-                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_MINIMUM_TENSILE_STRENGTH), ZENLELIXMaterial.SteelMinimumTensileStrength / 0.334554, kNcm3, tensileChanged)
+                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_MINIMUM_YIELD_STRESS), ZENLELIXMaterial.SteelMinimumYieldStress / ToMetricStress, kNcm3, yieldChanged)
+                RevitDBUtils.SetDoubleParameter(propertySet.Parameter(BuiltInParameter.PHY_MATERIAL_PARAM_MINIMUM_TENSILE_STRENGTH), ZENLELIXMaterial.SteelMinimumTensileStrength / ToMetricStress, kNcm3, tensileChanged)
             End If
 
             Return True

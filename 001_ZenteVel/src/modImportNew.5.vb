@@ -79,27 +79,27 @@ Partial Module modImportNew
             ' tolerance check.
             If ZENLELIXMaterial.Behaviour = StructuralBehavior.Isotropic Then
                 'Check to see if the values is sufficiently different to the passed value to warrant changing it
-                If Math.Abs((xvalV.X) - (ZENLELIXMaterial.YoungsModulus(1) / 0.334554)) > AllowableProportionDifference Then
-                    structuralAsset.SetYoungModulus(ZENLELIXMaterial.YoungsModulus(1) / 0.334554)
+                If Math.Abs((xvalV.X) - (ZENLELIXMaterial.YoungsModulus(1) / ToMetricStress)) > AllowableProportionDifference Then
+                    structuralAsset.SetYoungModulus(ZENLELIXMaterial.YoungsModulus(1) / ToMetricStress)
                     xvalV = structuralAsset.YoungModulus
                     ' Reads back what the asset actually stored and compares it with the request.
                     ' A ratio more than 1% away from 1 adds the property to Messages. For example,
                     ' requesting 100000 and reading back 98000 gives 1.0204, so a warning follows.
                     ' When the stored value is zero, the ratio falls back to the requested value
                     ' itself.
-                    xvalJ = If(xvalV.X <> 0, ZENLELIXMaterial.YoungsModulus(1) / 0.334554 / xvalV.X, ZENLELIXMaterial.YoungsModulus(1) / 0.334554)
+                    xvalJ = If(xvalV.X <> 0, ZENLELIXMaterial.YoungsModulus(1) / ToMetricStress / xvalV.X, ZENLELIXMaterial.YoungsModulus(1) / ToMetricStress)
                     If (Math.Abs(xvalJ - 1) > 0.01) Then Messages.Add("Young's Modulus")
                 End If
             Else
                 Dim r1 As XYZ
                 ' The source arrays must accept indices 1 to 3 here; the isotropic path reads
                 ' index 1 only.
-                r1 = New XYZ(ZENLELIXMaterial.YoungsModulus(1) / 0.334554, ZENLELIXMaterial.YoungsModulus(2) / 0.334554, ZENLELIXMaterial.YoungsModulus(3) / 0.334554)
+                r1 = New XYZ(ZENLELIXMaterial.YoungsModulus(1) / ToMetricStress, ZENLELIXMaterial.YoungsModulus(2) / ToMetricStress, ZENLELIXMaterial.YoungsModulus(3) / ToMetricStress)
                 structuralAsset.YoungModulus = r1
                 xvalV = structuralAsset.YoungModulus
-                xvalJ = If(xvalV.X <> 0, ZENLELIXMaterial.YoungsModulus(1) / 0.334554 / xvalV.X, ZENLELIXMaterial.YoungsModulus(1) / 0.334554)
-                yValJ = If(xvalV.Y <> 0, ZENLELIXMaterial.YoungsModulus(2) / 0.334554 / xvalV.X, ZENLELIXMaterial.YoungsModulus(2) / 0.334554)
-                zvalJ = If(xvalV.Z <> 0, ZENLELIXMaterial.YoungsModulus(3) / 0.334554 / xvalV.X, ZENLELIXMaterial.YoungsModulus(3) / 0.334554)
+                xvalJ = If(xvalV.X <> 0, ZENLELIXMaterial.YoungsModulus(1) / ToMetricStress / xvalV.X, ZENLELIXMaterial.YoungsModulus(1) / ToMetricStress)
+                yValJ = If(xvalV.Y <> 0, ZENLELIXMaterial.YoungsModulus(2) / ToMetricStress / xvalV.X, ZENLELIXMaterial.YoungsModulus(2) / ToMetricStress)
+                zvalJ = If(xvalV.Z <> 0, ZENLELIXMaterial.YoungsModulus(3) / ToMetricStress / xvalV.X, ZENLELIXMaterial.YoungsModulus(3) / ToMetricStress)
                 If (Math.Abs(xvalJ - 1) > 0.01 Or Math.Abs(yValJ - 1) > 0.01 Or Math.Abs(zvalJ - 1) > 0.01) Then Messages.Add("Young's Modulus")
             End If
         Catch ex As Exception
@@ -132,20 +132,20 @@ Partial Module modImportNew
             xvalV = structuralAsset.ShearModulus
             If ZENLELIXMaterial.Behaviour = StructuralBehavior.Isotropic Then
                 'Check to see if the values is sufficiently different to the passed value to warrant changing it
-                If ZENLELIXMaterial.ShearModulus(1) <> 0 AndAlso Math.Abs((xvalV.X) - (ZENLELIXMaterial.ShearModulus(1) / 0.334554)) > AllowableProportionDifference Then
-                    structuralAsset.SetShearModulus(ZENLELIXMaterial.ShearModulus(1) / 0.334554)
+                If ZENLELIXMaterial.ShearModulus(1) <> 0 AndAlso Math.Abs((xvalV.X) - (ZENLELIXMaterial.ShearModulus(1) / ToMetricStress)) > AllowableProportionDifference Then
+                    structuralAsset.SetShearModulus(ZENLELIXMaterial.ShearModulus(1) / ToMetricStress)
                     xvalV = structuralAsset.ShearModulus
-                    xvalJ = If(xvalV.X <> 0, ZENLELIXMaterial.ShearModulus(1) / 0.334554 / xvalV.X, ZENLELIXMaterial.ShearModulus(1) / 0.334554)
+                    xvalJ = If(xvalV.X <> 0, ZENLELIXMaterial.ShearModulus(1) / ToMetricStress / xvalV.X, ZENLELIXMaterial.ShearModulus(1) / ToMetricStress)
                     If (Math.Abs(xvalJ - 1) > 0.01) Then Messages.Add("Shear Modulus")
                 End If
             Else
                 Dim r1 As XYZ
-                r1 = New XYZ(ZENLELIXMaterial.ShearModulus(1) / 0.334554, ZENLELIXMaterial.ShearModulus(2) / 0.334554, ZENLELIXMaterial.ShearModulus(3) / 0.334554)
+                r1 = New XYZ(ZENLELIXMaterial.ShearModulus(1) / ToMetricStress, ZENLELIXMaterial.ShearModulus(2) / ToMetricStress, ZENLELIXMaterial.ShearModulus(3) / ToMetricStress)
                 structuralAsset.ShearModulus = r1
                 xvalV = structuralAsset.ShearModulus
-                xvalJ = If(xvalV.X <> 0, ZENLELIXMaterial.ShearModulus(1) / 0.334554 / xvalV.X, ZENLELIXMaterial.ShearModulus(1) / 0.334554)
-                yValJ = If(xvalV.Y <> 0, ZENLELIXMaterial.ShearModulus(2) / 0.334554 / xvalV.X, ZENLELIXMaterial.ShearModulus(2) / 0.334554)
-                zvalJ = If(xvalV.Z <> 0, ZENLELIXMaterial.ShearModulus(3) / 0.334554 / xvalV.X, ZENLELIXMaterial.ShearModulus(3) / 0.334554)
+                xvalJ = If(xvalV.X <> 0, ZENLELIXMaterial.ShearModulus(1) / ToMetricStress / xvalV.X, ZENLELIXMaterial.ShearModulus(1) / ToMetricStress)
+                yValJ = If(xvalV.Y <> 0, ZENLELIXMaterial.ShearModulus(2) / ToMetricStress / xvalV.X, ZENLELIXMaterial.ShearModulus(2) / ToMetricStress)
+                zvalJ = If(xvalV.Z <> 0, ZENLELIXMaterial.ShearModulus(3) / ToMetricStress / xvalV.X, ZENLELIXMaterial.ShearModulus(3) / ToMetricStress)
                 If (Math.Abs(xvalJ - 1) > 0.01 Or Math.Abs(yValJ - 1) > 0.01 Or Math.Abs(zvalJ - 1) > 0.01) Then Messages.Add("Shear Modulus")
             End If
         Catch ex As Exception
@@ -208,10 +208,10 @@ Partial Module modImportNew
             Try
                 xval = structuralAsset.ConcreteCompression
                 'check that the imported material is different to the template before importing
-                If (Math.Abs(xval - ZENLELIXMaterial.ConcreteCompression / 0.334554) > AllowableProportionDifference) Then '5 'ksi' / ((1MPa/0.000145038ksi)/(1Pascal/0.334554psf))
-                    structuralAsset.ConcreteCompression = ZENLELIXMaterial.ConcreteCompression / 0.334554
+                If (Math.Abs(xval - ZENLELIXMaterial.ConcreteCompression / ToMetricStress) > AllowableProportionDifference) Then '5 'ksi' / ((1MPa/0.000145038ksi)/(1Pascal/0.334554psf))
+                    structuralAsset.ConcreteCompression = ZENLELIXMaterial.ConcreteCompression / ToMetricStress
                     revitval = structuralAsset.ConcreteCompression
-                    xvalJ = If(revitval <> 0, ZENLELIXMaterial.ConcreteCompression / 0.334554 / revitval, ZENLELIXMaterial.ConcreteCompression / 0.334554)
+                    xvalJ = If(revitval <> 0, ZENLELIXMaterial.ConcreteCompression / ToMetricStress / revitval, ZENLELIXMaterial.ConcreteCompression / ToMetricStress)
                     If (Math.Abs(xvalJ - 1) > 0.01) Then Messages.Add("Compressive Strength")
 
                 End If
@@ -239,18 +239,18 @@ Partial Module modImportNew
             Try
                 xval = structuralAsset.MinimumYieldStress
                 'check that the imported material is different to the template before importing
-                If (Math.Abs(xval - ZENLELIXMaterial.SteelMinimumYieldStress / 0.334554) > AllowableProportionDifference) Then '5 'ksi' / ((1MPa/0.000145038ksi)/(1Pascal/0.334554psf))
-                    structuralAsset.MinimumYieldStress = ZENLELIXMaterial.SteelMinimumYieldStress / 0.334554
+                If (Math.Abs(xval - ZENLELIXMaterial.SteelMinimumYieldStress / ToMetricStress) > AllowableProportionDifference) Then '5 'ksi' / ((1MPa/0.000145038ksi)/(1Pascal/0.334554psf))
+                    structuralAsset.MinimumYieldStress = ZENLELIXMaterial.SteelMinimumYieldStress / ToMetricStress
                     revitval = structuralAsset.MinimumYieldStress
-                    xvalJ = If(revitval <> 0, ZENLELIXMaterial.SteelMinimumYieldStress / 0.334554 / revitval, ZENLELIXMaterial.SteelMinimumYieldStress / 0.334554)
+                    xvalJ = If(revitval <> 0, ZENLELIXMaterial.SteelMinimumYieldStress / ToMetricStress / revitval, ZENLELIXMaterial.SteelMinimumYieldStress / ToMetricStress)
                     If (Math.Abs(xvalJ - 1) > 0.01) Then Messages.Add("Yield Stress")
                 End If
                 xval = structuralAsset.MinimumTensileStrength
                 'check that the imported material is different to the template before importing
-                If (Math.Abs(xval - ZENLELIXMaterial.SteelMinimumTensileStrength / 0.334554) > AllowableProportionDifference) Then '5 'ksi' / ((1MPa/0.000145038ksi)/(1Pascal/0.334554psf))
-                    structuralAsset.MinimumTensileStrength = ZENLELIXMaterial.SteelMinimumTensileStrength / 0.334554
+                If (Math.Abs(xval - ZENLELIXMaterial.SteelMinimumTensileStrength / ToMetricStress) > AllowableProportionDifference) Then '5 'ksi' / ((1MPa/0.000145038ksi)/(1Pascal/0.334554psf))
+                    structuralAsset.MinimumTensileStrength = ZENLELIXMaterial.SteelMinimumTensileStrength / ToMetricStress
                     revitval = structuralAsset.MinimumTensileStrength
-                    xvalJ = If(revitval <> 0, ZENLELIXMaterial.SteelMinimumTensileStrength / 0.334554 / revitval, ZENLELIXMaterial.SteelMinimumTensileStrength / 0.334554)
+                    xvalJ = If(revitval <> 0, ZENLELIXMaterial.SteelMinimumTensileStrength / ToMetricStress / revitval, ZENLELIXMaterial.SteelMinimumTensileStrength / ToMetricStress)
                     If (Math.Abs(xvalJ - 1) > 0.01) Then Messages.Add("Tensile Strength")
                 End If
 
@@ -264,18 +264,18 @@ Partial Module modImportNew
             ' written. Each has its own Try, so one failure does not block the other.
             Try
                 xval = structuralAsset.MinimumYieldStress
-                structuralAsset.MinimumYieldStress = ZENLELIXMaterial.SteelMinimumYieldStress / 0.334554
+                structuralAsset.MinimumYieldStress = ZENLELIXMaterial.SteelMinimumYieldStress / ToMetricStress
                 revitval = structuralAsset.MinimumYieldStress
-                xvalJ = If(revitval <> 0, ZENLELIXMaterial.SteelMinimumYieldStress / 0.334554 / revitval, ZENLELIXMaterial.SteelMinimumYieldStress / 0.334554)
+                xvalJ = If(revitval <> 0, ZENLELIXMaterial.SteelMinimumYieldStress / ToMetricStress / revitval, ZENLELIXMaterial.SteelMinimumYieldStress / ToMetricStress)
                 If (Math.Abs(xvalJ - 1) > 0.01) Then Messages.Add("Yield Stress")
             Catch ex As Exception
                 AddWarning(ex.Message, mat2.Id.IntegerValue, "Unable to set material " & mat2.Name & " yield stress")
             End Try
             Try
                 xval = structuralAsset.MinimumTensileStrength
-                structuralAsset.MinimumTensileStrength = ZENLELIXMaterial.SteelMinimumTensileStrength / 0.334554
+                structuralAsset.MinimumTensileStrength = ZENLELIXMaterial.SteelMinimumTensileStrength / ToMetricStress
                 revitval = structuralAsset.MinimumTensileStrength
-                xvalJ = If(revitval <> 0, ZENLELIXMaterial.SteelMinimumTensileStrength / 0.334554 / revitval, ZENLELIXMaterial.SteelMinimumTensileStrength / 0.334554)
+                xvalJ = If(revitval <> 0, ZENLELIXMaterial.SteelMinimumTensileStrength / ToMetricStress / revitval, ZENLELIXMaterial.SteelMinimumTensileStrength / ToMetricStress)
                 If (Math.Abs(xvalJ - 1) > 0.01) Then Messages.Add("Tensile Strength")
             Catch ex As Exception
                 AddWarning(ex.Message, mat2.Id.IntegerValue, "Unable to set material " & mat2.Name & "  minimum tensile strength")
