@@ -295,7 +295,7 @@ Partial Module modImport
             ' When no project type is mapped, the family is loaded first and the type is then
             ' looked up by family and type name.
             If LoadFamilyNameForColumn(pair.fName, pair.tName) Then
-                nextType = FindIfSectionExistsInProject(pair.fName, pair.tName, 1)
+                nextType = FindIfSectionExistsInProject(pair.fName, pair.tName, eFRAME.Column)
                 If nextType IsNot Nothing Then
                     col.Symbol = nextType
                     LogChange("Changed Column section", col.Id, "from " & thisFamilyTypeName & " to " & ZENLELIXSectionName)
@@ -339,7 +339,7 @@ Partial Module modImport
             End If
         Else
             If LoadFamilyNameForBeam(pair.fName, pair.tName) Then
-                nextType = FindIfSectionExistsInProject(pair.fName, pair.tName, 2)
+                nextType = FindIfSectionExistsInProject(pair.fName, pair.tName, eFRAME.Beam)
                 If nextType IsNot Nothing Then
                     beam.Symbol = nextType
                     LogChange("Changed Beam section", beam.Id, "from " & thisFamilyTypeName & " to " & ZENLELIXSectionName)
@@ -379,7 +379,7 @@ Partial Module modImport
             End If
         Else
             If LoadFamilyNameForBeam(pair.fName, pair.tName) Then
-                nextType = FindIfSectionExistsInProject(pair.fName, pair.tName, 3)
+                nextType = FindIfSectionExistsInProject(pair.fName, pair.tName, eFRAME.Brace)
                 If nextType IsNot Nothing Then
                     brace.Symbol = nextType
                     LogChange("Changed Brace section", brace.Id, "from " & thisFamilyTypeName & " to " & ZENLELIXSectionName)

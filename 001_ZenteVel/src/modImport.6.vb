@@ -53,7 +53,7 @@ Partial Module modImport
                 If If(EXRFileVersionNumber < 5, AutodeskModel.RevitLines(i).ID = -1, Not etabsFramesInRevit.Contains(i)) Then
                     Select Case AutodeskModel.RevitLines(i).LineType
 
-                        Case 1
+                        Case eFRAME.Column
                             Dim testVector As XYZ = AutodeskModel.RevitLines(i).NodePoint1
 
                             Dim bottomSpliceHeight As Double = 0.0
@@ -79,7 +79,7 @@ Partial Module modImport
                                 End If
                                 LogChange("Added Column", addedFrameToId(i), changeInfo)
                             End If
-                        Case 2, 3
+                        Case eFRAME.Beam, eFRAME.Brace
                             Dim tempListOneElement As List(Of Integer) = New List(Of Integer)()
                             tempListOneElement.Add(i)
                             addedFrameToId(i) = AddOneZENLELIXFrameObject(AutodeskModel, tempListOneElement, 0.0, 0.0)
@@ -87,7 +87,7 @@ Partial Module modImport
                             If framesToReplaceIds.ContainsKey(i) Then
                                 changeInfo = "to replace " + framesToReplaceIds(i).ToString
                             End If
-                            LogChange(If(AutodeskModel.RevitLines(i).LineType = 2, "Added Beam", "Added Brace"), addedFrameToId(i), changeInfo)
+                            LogChange(If(AutodeskModel.RevitLines(i).LineType = eFRAME.Beam, "Added Beam", "Added Brace"), addedFrameToId(i), changeInfo)
                             iCounter = iCounter + 1
                     End Select
 
@@ -133,7 +133,7 @@ Partial Module modImport
             If modGlobal.GetFormCancelled() Then Return
 
             Try
-                If AutodeskModel.RevitLines(i).LineType = 1 Then
+                If AutodeskModel.RevitLines(i).LineType = eFRAME.Column Then
                     If Not allMeshedNewObjects(i) Then
                         Dim meshedIndices As Integer() = New Integer(0) {}
                         If Not String.IsNullOrEmpty(AutodeskModel.RevitLines(i).GUIDS.RevitGUID) Then
@@ -304,7 +304,7 @@ Partial Module modImport
             Try
                 i1 = AutodeskModel.RevitLines(i).LineType
 
-                If i1 = 2 Or i1 = 3 Then
+                If i1 = eFRAME.Beam Or i1 = eFRAME.Brace Then
 
                     If Not allMeshedNewObjects(i) Then
                         Dim meshedIndices As Integer() = New Integer(0) {}
@@ -319,7 +319,7 @@ Partial Module modImport
                                 If newMember <> ElementId.InvalidElementId Then
                                     iCounter = iCounter + 1
                                     totalNewMembers = totalNewMembers + 1
-                                    LogChange(If(i1 = 2, "Added Beam", "Added Brace"), newMember, "")
+                                    LogChange(If(i1 = eFRAME.Beam, "Added Beam", "Added Brace"), newMember, "")
                                 End If
                             Next
                         End If

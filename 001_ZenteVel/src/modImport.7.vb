@@ -237,7 +237,7 @@ Partial Module modImport
                 If wasMeshed And Not isPrecastSlab Then
 
                     Select Case lineType
-                        Case 1
+                        Case eFRAME.Column
                             listMeshIndices = AutodeskModel.FindMeshedLines(anElement.Id.IntegerValue, anElement.UniqueId, GUIDName, lineType)
                             ' A meshed element is replaced only when ImportGeometry is on as well.
                             ' Otherwise a mapping choice above 0 redirects LineNo, the section and
@@ -251,7 +251,7 @@ Partial Module modImport
                                 matno = Math.Max(AutodeskModel.RevitLines(LineNo).MatNo, AutodeskModel.RevitLines(LineNo).Section.MatNo)
                             End If
 
-                        Case 2
+                        Case eFRAME.Beam
                             listMeshIndices = AutodeskModel.FindMeshedLines(anElement.Id.IntegerValue, anElement.UniqueId, GUIDName, lineType)
                             If ImportGeometry AndAlso BeamBraceDeleteAndCreatedETABMeshedOnes Then
                                 replaceIt = True
@@ -262,7 +262,7 @@ Partial Module modImport
                                 matno = Math.Max(AutodeskModel.RevitLines(LineNo).MatNo, AutodeskModel.RevitLines(LineNo).Section.MatNo)
                             End If
 
-                        Case 3
+                        Case eFRAME.Brace
                             listMeshIndices = AutodeskModel.FindMeshedLines(anElement.Id.IntegerValue, anElement.UniqueId, GUIDName, lineType)
                             If ImportGeometry AndAlso BeamBraceDeleteAndCreatedETABMeshedOnes Then
                                 replaceIt = True
@@ -277,9 +277,9 @@ Partial Module modImport
                 ElseIf isPrecastSlab Then
                     ' A precast slab is handled as a beam, and from here LineNo indexes
                     ' RevitFloors rather than RevitLines.
-                    lineType = 2
-                    sectionName = If(LineNo > 0 AndAlso lineType <> 1 AndAlso lineType <> 3, AutodeskModel.RevitFloors(LineNo).Section.Name, "")
-                    matno = If(LineNo > 0 AndAlso lineType <> 1 AndAlso lineType <> 3, Math.Max(AutodeskModel.RevitFloors(LineNo).MatNo, AutodeskModel.RevitFloors(LineNo).Section.MatNo), 0)
+                    lineType = eFRAME.Beam
+                    sectionName = If(LineNo > 0 AndAlso lineType <> eFRAME.Column AndAlso lineType <> eFRAME.Brace, AutodeskModel.RevitFloors(LineNo).Section.Name, "")
+                    matno = If(LineNo > 0 AndAlso lineType <> eFRAME.Column AndAlso lineType <> eFRAME.Brace, Math.Max(AutodeskModel.RevitFloors(LineNo).MatNo, AutodeskModel.RevitFloors(LineNo).Section.MatNo), 0)
 
                 ElseIf ImportGeometry AndAlso AutodeskModel.wasLineErased(LineNo, anElement.Id.IntegerValue, anElement.UniqueId, GUIDName) Then
                     eraseIt = True
@@ -294,7 +294,7 @@ Partial Module modImport
                 Dim localtopSpliceHeight As Double = 0.0
 
                 Dim addedColumnNos As List(Of Integer) = Nothing
-                If lineType = 1 Then
+                If lineType = eFRAME.Column Then
                     Dim bottomJoint As XYZ = AutodeskModel.RevitLines(LineNo).NodePoint1
                     addedColumnNos = AutodeskModel.GetPhysicalColumn(LineNo, localbottomSpliceHeight, localtopSpliceHeight)
                     If addedColumnNos Is Nothing Then
@@ -322,7 +322,7 @@ Partial Module modImport
                 ' For columns the returned indices are all of the physical segments, not just
                 ' LineNo.
                 If listMeshIndices Is Nothing Then
-                    If lineType = 1 Then
+                    If lineType = eFRAME.Column Then
                         listMeshIndices = addedColumnNos
                     Else
                         listMeshIndices = New List(Of Integer) From {LineNo}
@@ -368,7 +368,7 @@ Partial Module modImport
                 ' Releases, offsets and level offsets are skipped for frames marked to move. Those
                 ' frames get their location later through MoveRevitFrame.
                 If ImportGeometry And Not wasMeshed And Not moveIt Then
-                    If lineType = 1 Then
+                    If lineType = eFRAME.Column Then
                         Dim topReversed As Boolean = AutodeskModel.RevitLines(LineNo).z2 < AutodeskModel.RevitLines(LineNo).z1
 
                         Dim bottomReversed As Boolean = AutodeskModel.RevitLines(addedElementIndex).z2 < AutodeskModel.RevitLines(addedElementIndex).z1
@@ -472,7 +472,7 @@ Partial Module modImport
         Dim frameType As Integer = AutodeskModel.RevitLines(firstLineNo).LineType
         ' Beams (type 2) are compared against plan offset points, and every other type against
         ' plain offset points.
-        If frameType = 2 Then
+        If frameType = eFRAME.Beam Then
             bottomOffsetPoint = AutodeskModel.RevitLines(firstLineNo).PlanOffsetPoint1
             topOffsetPoint = AutodeskModel.RevitLines(lastLineNo).PlanOffsetPoint2
         Else
@@ -613,7 +613,7 @@ Partial Module modImport
 
         Dim lineType As Integer = AutodeskModel.RevitLines(lineNo).LineType
         ' Truss members with lineType 1 are moved as frames rather than as columns.
-        If lineType = 1 And Not IsATrussMember(elementId) Then
+        If lineType = eFRAME.Column And Not IsATrussMember(elementId) Then
 
             Dim bottomSpliceHeight As Double
             Dim topSpliceHeight As Double

@@ -127,17 +127,17 @@ Partial Module modImport
         Try
             ' Truss members are always treated as braces, whatever line type was passed.
             If IsATrussMember(memb.Id) Then
-                ltype = 3
+                ltype = eFRAME.Brace
             End If
 
             ' Only 1 (column), 2 (beam) and 3 (brace) assign a section. Types 4 to 6 leave the
             ' member unchanged.
             Select Case ltype
-                Case 1
+                Case eFRAME.Column
                     SetOneColumnSection(memb, ZENLELIXSectionName)
-                Case 2
+                Case eFRAME.Beam
                     SetOneBeamSection(memb, ZENLELIXSectionName, isPrecastSlab)
-                Case 3
+                Case eFRAME.Brace
                     SetOneBraceSection(memb, ZENLELIXSectionName)
                 Case 4
 

@@ -143,11 +143,11 @@ Partial Module modImport
 							Else
 								Select Case structuralType
 								Case Autodesk.Revit.DB.Structure.StructuralType.Column
-									LineType = 1
+									LineType = eFRAME.Column
 								Case Autodesk.Revit.DB.Structure.StructuralType.Beam
-									LineType = 2
+									LineType = eFRAME.Beam
 								Case Autodesk.Revit.DB.Structure.StructuralType.Brace
-									LineType = 3
+									LineType = eFRAME.Brace
 								Case Else
 									'do nothing
 								End Select

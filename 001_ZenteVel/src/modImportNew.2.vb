@@ -104,7 +104,7 @@ Partial Friend Module modImportNew
                 End If
                 Dim lType As Integer = AutodeskModel.RevitLines(i).LineType
                 Select Case lType
-                    Case 1
+                    Case eFRAME.Column
                         If ParametricColumnFamilyNamesInUse.ContainsKey(zenlelixType) Then
                             ParametricColumnFamilyNamesInUse(zenlelixType).Add(zenlelixSection)
                         Else
@@ -173,10 +173,10 @@ Partial Friend Module modImportNew
                 If IsReimportedRevitTrussMember(AutodeskModel.RevitLines(i).GUIDS.RevitGUID) Then
                     ' Members of an existing Revit truss are routed into the brace dictionaries
                     ' and brace selections, whatever their analysis line type.
-                    lType = 3 ' temporarily treat Truss MEMbers like Braces
+                    lType = eFRAME.Brace ' temporarily treat Truss MEMbers like Braces
                 End If
                 Select Case lType
-                    Case 1
+                    Case eFRAME.Column
                         ' Only the first line with a given section name picks the Revit type.
                         ' Later lines with the same name reuse that choice.
                         If Not ZENLELIXColumnSections.ContainsKey(zenlelixSection) Then
@@ -193,7 +193,7 @@ Partial Friend Module modImportNew
                                 'we can create a parametric family to hold the new column or framing section
                                 ' need name of the basic type to help us find the preexisting parametric family
                                 familyName = GetParametricTypeCapitalization(zenlelixType, AvailableColumnTypes)
-                                If AddParametricTypeToAvailableTypes(familyName, zenlelixSection, 1, AvailableColumnTypes) Then
+                                If AddParametricTypeToAvailableTypes(familyName, zenlelixSection, eFRAME.Column, AvailableColumnTypes) Then
                                     ' For a parametric family the type name is the section name
                                     ' itself, because AddParametricTypeToAvailableTypes registers
                                     ' it under that name.
@@ -211,7 +211,7 @@ Partial Friend Module modImportNew
                                 End If
                             End If
                         End If
-                    Case 2
+                    Case eFRAME.Beam
                         If Not ZENLELIXBeamSections.ContainsKey(zenlelixSection) Then
                             ZENLELIXBeamSections(zenlelixSection) = AutodeskModel.RevitLines(i).Section
 
@@ -221,7 +221,7 @@ Partial Friend Module modImportNew
                                 SelectedBeamTypes(zenlelixSection) = New PairStrings(beamFamilyName, actualTypeName)
                             ElseIf parametric Then
                                 beamFamilyName = GetParametricTypeCapitalization(zenlelixType, AvailableFramingTypes)
-                                If AddParametricTypeToAvailableTypes(beamFamilyName, zenlelixSection, 2, AvailableFramingTypes) Then
+                                If AddParametricTypeToAvailableTypes(beamFamilyName, zenlelixSection, eFRAME.Beam, AvailableFramingTypes) Then
                                     SelectedBeamTypes(zenlelixSection) = New PairStrings(beamFamilyName, zenlelixSection)
                                 Else
                                     SelectedBeamTypes(zenlelixSection) = New PairStrings("", "")
@@ -237,7 +237,7 @@ Partial Friend Module modImportNew
                             End If
 
                         End If
-                    Case 3
+                    Case eFRAME.Brace
                         If Not ZENLELIXBraceSections.ContainsKey(zenlelixSection) Then
                             ZENLELIXBraceSections(zenlelixSection) = AutodeskModel.RevitLines(i).Section
 
@@ -247,7 +247,7 @@ Partial Friend Module modImportNew
                                 SelectedBraceTypes(zenlelixSection) = New PairStrings(braceFamilyName, actualBraceTypeName)
                             ElseIf parametric Then
                                 braceFamilyName = GetParametricTypeCapitalization(zenlelixType, AvailableFramingTypes)
-                                If AddParametricTypeToAvailableTypes(braceFamilyName, zenlelixSection, 3, AvailableFramingTypes) Then
+                                If AddParametricTypeToAvailableTypes(braceFamilyName, zenlelixSection, eFRAME.Brace, AvailableFramingTypes) Then
                                     SelectedBraceTypes(zenlelixSection) = New PairStrings(braceFamilyName, zenlelixSection)
                                 Else
                                     SelectedBraceTypes(zenlelixSection) = New PairStrings("", "")
@@ -296,7 +296,7 @@ Partial Friend Module modImportNew
                 actualTypeName = GetParametricTypeCapitalization(beamFamilyName, AvailableFramingTypes)
                 ' Precast slab beams are looked up as framing (line type 2), so the framing family
                 ' filenames are used.
-                If AddParametricTypeToAvailableTypes(actualTypeName, beamSectionName, 2, AvailableFramingTypes) Then
+                If AddParametricTypeToAvailableTypes(actualTypeName, beamSectionName, eFRAME.Beam, AvailableFramingTypes) Then
                     SelectedPrecastSlabBeamTypes(beamSectionName) = New PairStrings(actualTypeName, beamSectionName)
                 Else
                     SelectedPrecastSlabBeamTypes(beamSectionName) = New PairStrings("", "")
@@ -341,11 +341,11 @@ Partial Friend Module modImportNew
             familyFilePath = Nothing
             ' Line type 1 uses column files, 2 and 3 use framing files. Any other value, or a
             ' family with no registered file, leaves familyFilePath as Nothing.
-            If lt = 1 Then
+            If lt = eFRAME.Column Then
                 If ColumnFamilyFilenames.ContainsKey(familyName) Then
                     familyFilePath = ColumnFamilyFilenames(familyName)
                 End If
-            ElseIf lt = 2 Or lt = 3 Then
+            ElseIf lt = eFRAME.Beam Or lt = eFRAME.Brace Then
                 If FramingFamilyFilenames.ContainsKey(familyName) Then
                     familyFilePath = FramingFamilyFilenames(familyName)
                 End If

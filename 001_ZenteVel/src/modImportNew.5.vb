@@ -315,16 +315,16 @@ Partial Module modImportNew
         Dim counter As Integer = 0
         ' The progress total counts column, beam and brace sections only.
         Dim numberSections As Integer = ZENLELIXColumnSections.Count + ZENLELIXBeamSections.Count + ZENLELIXBraceSections.Count
-        ImportAddZENLELIXSections(ZENLELIXColumnSections, SelectedColumnTypes, 1, counter, numberSections, defaultColumnType?.Name)
+        ImportAddZENLELIXSections(ZENLELIXColumnSections, SelectedColumnTypes, eFRAME.Column, counter, numberSections, defaultColumnType?.Name)
         ' Captured right after the column pass, so it includes column types loaded or created
         ' there. The framing list is captured only after the beam, brace and precast slab passes.
         ProjectColumnFamilyTypes = GetProjectSectionTypes(BuiltInCategory.OST_StructuralColumns)
-        ImportAddZENLELIXSections(ZENLELIXBeamSections, SelectedBeamTypes, 2, counter, numberSections, defaultFramingType?.Name)
-        ImportAddZENLELIXSections(ZENLELIXBraceSections, SelectedBraceTypes, 3, counter, numberSections, defaultFramingType?.Name)
+        ImportAddZENLELIXSections(ZENLELIXBeamSections, SelectedBeamTypes, eFRAME.Beam, counter, numberSections, defaultFramingType?.Name)
+        ImportAddZENLELIXSections(ZENLELIXBraceSections, SelectedBraceTypes, eFRAME.Brace, counter, numberSections, defaultFramingType?.Name)
         If ZENLELIXPrecastSlabSections IsNot Nothing Then
             ' Precast slab sections use line type 2, so they are looked up in the framing category
             ' like beams.
-            ImportAddZENLELIXSections(ZENLELIXPrecastSlabSections, SelectedPrecastSlabBeamTypes, 2, counter, numberSections, defaultFramingType?.Name)
+            ImportAddZENLELIXSections(ZENLELIXPrecastSlabSections, SelectedPrecastSlabBeamTypes, eFRAME.Beam, counter, numberSections, defaultFramingType?.Name)
         End If
         ProjectFramingFamilyTypes = GetProjectSectionTypes(BuiltInCategory.OST_StructuralFraming)
     End Sub
@@ -429,7 +429,7 @@ Partial Module modImportNew
 
     Private Function FindSectionsFamily(ByVal familyName As String, ByVal lt As Integer) As Family
         ' lt 1 selects structural columns; every other value selects structural framing.
-        Dim cat As BuiltInCategory = If(lt = 1, BuiltInCategory.OST_StructuralColumns, BuiltInCategory.OST_StructuralFraming)
+        Dim cat As BuiltInCategory = If(lt = eFRAME.Column, BuiltInCategory.OST_StructuralColumns, BuiltInCategory.OST_StructuralFraming)
         Dim crtFamilies As List(Of Family)
 
         crtFamilies = RevitDBUtils.GetFamiliesOfCat(cat)

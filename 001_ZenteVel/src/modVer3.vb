@@ -252,7 +252,7 @@ Module modVer3
                 ' Vertical lines (type 1) are grouped by plan position into columnStacks, each
                 ' stack keyed by bottom elevation, so GetPhysicalColumn can walk a column upward.
                 ' A second column with the same plan key and bottom elevation replaces the first.
-                If AutoDeskModel.RevitLines(i).LineType = 1 Then
+                If AutoDeskModel.RevitLines(i).LineType = eFRAME.Column Then
                     Dim nodalPoint As XYZ = AutoDeskModel.RevitLines(i).NodePoint1_2D
                     If Not AutoDeskModel.columnStacks.ContainsKey(nodalPoint) Then
                         AutoDeskModel.columnStacks(nodalPoint) = New SortedDictionary(Of Double, Integer)(New cLevelElevCompare)
@@ -1410,13 +1410,13 @@ Module modVer3
             For iLine = 1 To NumberRevitLines
                 Select Case RevitLines(iLine).LineType
 
-                    Case 1
+                    Case eFRAME.Column
                         NoColumns = NoColumns + 1
 
-                    Case 2
+                    Case eFRAME.Beam
                         NoBeams = NoBeams + 1
 
-                    Case 3
+                    Case eFRAME.Brace
                         noBraces = noBraces + 1
 
                 End Select
@@ -1590,7 +1590,7 @@ Module modVer3
 
             Select Case lt
 
-                Case 1
+                Case eFRAME.Column
 
                     If etabsNewGuid <> Guid.Empty And meshedColumnObjectGuids.ContainsKey(etabsNewGuid) Then
 
@@ -1606,7 +1606,7 @@ Module modVer3
 
                     End If
 
-                Case 2
+                Case eFRAME.Beam
 
                     If etabsNewGuid <> Guid.Empty And meshedBeamObjectGuids.ContainsKey(etabsNewGuid) Then
 
@@ -1622,7 +1622,7 @@ Module modVer3
 
                     End If
 
-                Case 3
+                Case eFRAME.Brace
 
                     If etabsNewGuid <> Guid.Empty And meshedBraceObjectGuids.ContainsKey(etabsNewGuid) Then
 
@@ -3056,8 +3056,8 @@ Module modVer3
                     lt = IR(0) Mod 100
                     If ArcNo > 0 Then lt = CheckLineType(x1, y1, z1, x2, Y2, z2)
 
-                    Dim isRoundBar As Integer = If(lt = 1 AndAlso String.Compare(Section.Type, "Round Bar", True) = 0, 1, 0)
-                    If isRoundBar Or String.Compare(Section.Type, "Plate") = 0 Then lt = 3
+                    Dim isRoundBar As Integer = If(lt = eFRAME.Column AndAlso String.Compare(Section.Type, "Round Bar", True) = 0, 1, 0)
+                    If isRoundBar Or String.Compare(Section.Type, "Plate") = 0 Then lt = eFRAME.Brace
 
                     Return lt
 
@@ -3232,12 +3232,12 @@ Module modVer3
             ' (0,0,0)-(5,0,10) gives 3.
             Dim LT As Integer = 0
 
-            If Math.Abs(z1 - z2) < 0.01 Then
-                LT = 2
-            ElseIf Math.Abs(x1 - x2) < 0.01 And Math.Abs(y1 - y2) < 0.01 Then
-                LT = 1
+            If Math.Abs(z1 - z2) < Tolerance Then
+                LT = eFRAME.Beam
+            ElseIf Math.Abs(x1 - x2) < Tolerance And Math.Abs(y1 - y2) < Tolerance Then
+                LT = eFRAME.Column
             Else
-                LT = 3
+                LT = eFRAME.Brace
             End If
             Return LT
 
