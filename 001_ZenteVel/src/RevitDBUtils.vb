@@ -38,7 +38,7 @@ Module RevitDBUtils
         GetCurrentRevitReleaseAndBuild(commandData)
 
         ' Any release string containing "2016" passes.
-        If CurrentRevitRelease.Contains("2016") = False Then
+        If CurrentRevitRelease.Contains(RevitRelease) = False Then
             MsgBox("ZenleLixXRevit Version 2016.1 requires Revit Structure 2016", MsgBoxStyle.Exclamation)
             Return False
         End If
@@ -378,9 +378,9 @@ Module RevitDBUtils
     ''' </summary>
     Friend Function RevitBuild() As String
         If Environment.Is64BitOperatingSystem Then
-            Return "20150506_1715(x64)"
+            Return ConstRevitBuild & "(x64)"
         Else
-            Return "20150506_1715"
+            Return ConstRevitBuild
         End If
     End Function
 

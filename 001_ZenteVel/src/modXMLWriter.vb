@@ -149,7 +149,7 @@ Module modXMLWriter
         ' attributes at all.
         Dim AttributesValues As List(Of String) = New List(Of String) From _
             {
-                "2016", _
+                RevitRelease, _
                 RevitDBUtils.RevitBuild(), _
                 CurrentRevitRelease, _
                 CurrentRevitBuild _
