@@ -291,7 +291,7 @@ namespace Autodesk.Revit.DB
             BuiltInParameter.MATERIAL_PARAM_STRUCTURAL_MATERIAL_TYPE, BuiltInParameter.MATERIAL_PARAM_STRUCTURAL_BEHAVIOR,
             BuiltInParameter.MATERIAL_PARAM_LIGHT_WEIGHT, BuiltInParameter.PROPERTY_SET_ASSET_CLASS,
             BuiltInParameter.INSTANCE_HEAD_OFFSET_PARAM,
-            (BuiltInParameter)(-1015001), // the area load's distribution, set to 0 (modImport.4.vb)
+            (BuiltInParameter)(-1015001), // the area load's distribution, set to 0 (modImport.AreaLoadsWallsAndFloors.vb)
         };
 
         internal static StorageType StorageOf(BuiltInParameter bip)
