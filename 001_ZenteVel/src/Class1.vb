@@ -332,8 +332,11 @@ Public Class NewModelExportCommand
             ' This point is reached only after the else branch has opened the export file,
             ' because an empty path returns first, so nModelFile is always a real file number
             ' here.
-            SaveAutoDeskModel(s_Model, nModelFile)
-            FileClose(nModelFile)
+            Try
+                SaveAutoDeskModel(s_Model, nModelFile)
+            Finally
+                FileClose(nModelFile)
+            End Try
 
 
             CloseLogFile()
@@ -890,8 +893,11 @@ Public Class UpdateModelExportCommand
                 FileOpen(nModelFile, smsg, OpenMode.Binary, OpenAccess.ReadWrite, OpenShare.LockWrite)
 
             End If
-            SaveAutoDeskModel(s_Model, nModelFile)
-            FileClose(nModelFile)
+            Try
+                SaveAutoDeskModel(s_Model, nModelFile)
+            Finally
+                FileClose(nModelFile)
+            End Try
 
 
             CloseLogFile()
@@ -973,7 +979,7 @@ Public Class ClassTest
 
         For Each acurve In IloCurvas
 
-            pathList.Add(IloCurvas.First.GetEndPoint(1))
+            pathList.Add(acurve.GetEndPoint(1))
 
         Next
 
