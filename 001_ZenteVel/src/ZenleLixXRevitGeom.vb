@@ -294,7 +294,7 @@ Module ZenleLixXRevitGeom
    ''' still match, though their distance is about 0.0156.
    ''' </summary>
    Friend Function SameDBXYZs(ByVal pt1 As XYZ, ByVal pt2 As XYZ, ByVal tol As Double) As Boolean
-      If Math.Abs(pt1.X - pt2.X) > tol OrElse Math.Abs(pt1.Y - pt2.Y) > tol OrElse Math.Abs(pt1.Z - pt2.Z) >= tol Then
+      If Math.Abs(pt1.X - pt2.X) > tol OrElse Math.Abs(pt1.Y - pt2.Y) > tol OrElse Math.Abs(pt1.Z - pt2.Z) > tol Then
 
          'dbxyzs are not same
          Return False
