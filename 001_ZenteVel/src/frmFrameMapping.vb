@@ -326,7 +326,7 @@ Friend Class frmFrameMapping
     Private Sub ComboBox_SelectedIndexChanged(sender As System.Object, e As System.EventArgs)
         ''store the selected item 
         Dim cBox As DataGridViewComboBoxEditingControl = DirectCast(sender, DataGridViewComboBoxEditingControl)
-        If cBox Is Nothing Then Return
+        If cBox Is Nothing OrElse cBox.SelectedItem Is Nothing Then Return
         Dim selItem As String = cBox.SelectedItem.ToString
         ''now update the combo change
         If m_currentDgv IsNot Nothing Then
