@@ -243,9 +243,10 @@ Partial Module modExport
             retPoints = New List(Of XYZ)
             For Each item As Curve In activeCurves
                 ' Tessellate includes each curve's end points, so where two curves meet the shared
-                ' point appears twice in a row, and the segment between those two entries has
-                ' equal start and end.
-                retPoints.AddRange(item.Tessellate)
+                ' point is added only once.
+                For Each pt As XYZ In item.Tessellate
+                    If retPoints.Count = 0 OrElse Not retPoints(retPoints.Count - 1).IsAlmostEqualTo(pt) Then retPoints.Add(pt)
+                Next
             Next
             Return retPoints
         End If
