@@ -166,9 +166,9 @@ Partial Module modExport
                 ' Every structural type other than Column, including Brace, gets the beam type
                 ' name.
                 If Not strtype = StructuralType.Column Then
-                    sectionTypeStr = "C-CHANNEL"
+                    sectionTypeStr = "W-WIDE FLANGE"
                 Else
-                    sectionTypeStr = "C-CHANNEL-COLUMN"
+                    sectionTypeStr = "W-WIDE FLANGE-COLUMN"
                 End If
 
             Case ESectionType.SST_SteelRoundBar
