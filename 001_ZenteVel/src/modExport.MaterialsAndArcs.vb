@@ -268,8 +268,8 @@ Partial Module modExport
                                 End If
                             End If
                             ' When radius, centre and endpoints match but the normal differs, the
-                            ' scan stops here and later entries are not compared.
-                            Exit For
+                            ' scan moves on and later entries are still compared.
+                            Continue For
                         End If
                     End If
                 End If
