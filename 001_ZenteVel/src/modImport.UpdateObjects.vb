@@ -189,8 +189,8 @@ Partial Module modImport
                                                            ByRef openingsToReplaceIds As SortedDictionary(Of Integer, ElementId),
                                                            ByRef IDSet As List(Of ElementId)) As SortedDictionary(Of Integer, ElementId)
 
-        ' Unlike the wall pass, no category test is applied, so every Opening in the collection
-        ' goes to UpdateOneRevitFloorOpening and adds to the shared openings counter.
+        ' Openings in the wall pass category are skipped here, so each Opening in the collection
+        ' goes to only one pass and adds to the shared openings counter once.
         Dim collector As ICollection(Of ElementId) = RevitDBUtils.GetElementsOfClass(GetType(Opening), DoRevitSelectedItemsOnly)
 
         Dim openingsToIDs As New SortedDictionary(Of Integer, ElementId)
@@ -211,6 +211,9 @@ Partial Module modImport
 
             Dim cat As Category = ele.Category
             Dim bic As BuiltInCategory = If(cat IsNot Nothing, cat.Id.IntegerValue, -1)
+            If CInt(bic) = -2000997 Then
+                Continue For
+            End If
 
 
             Try
