@@ -77,7 +77,7 @@ Partial Module modImport
                                 If framesToReplaceIds.ContainsKey(i) Then
                                     changeInfo = "to replace " + framesToReplaceIds(i).ToString
                                 End If
-                                LogChange("Added Column", addedFrameToId(i), changeInfo)
+                                If addedFrameToId(i) <> ElementId.InvalidElementId Then LogChange("Added Column", addedFrameToId(i), changeInfo)
                             End If
                         Case eFRAME.Beam, eFRAME.Brace
                             Dim tempListOneElement As List(Of Integer) = New List(Of Integer)()
@@ -87,7 +87,7 @@ Partial Module modImport
                             If framesToReplaceIds.ContainsKey(i) Then
                                 changeInfo = "to replace " + framesToReplaceIds(i).ToString
                             End If
-                            LogChange(If(AutodeskModel.RevitLines(i).LineType = eFRAME.Beam, "Added Beam", "Added Brace"), addedFrameToId(i), changeInfo)
+                            If addedFrameToId(i) <> ElementId.InvalidElementId Then LogChange(If(AutodeskModel.RevitLines(i).LineType = eFRAME.Beam, "Added Beam", "Added Brace"), addedFrameToId(i), changeInfo)
                             iCounter = iCounter + 1
                     End Select
 

@@ -510,7 +510,7 @@ Partial Module modImport
                                 AutoDeskModel.RevitArcs, zenlelixWallIndex)
                     replacingWallMsg = ""
                     If wallsToReplaceIds.ContainsKey(zenlelixWallIndex) Then replacingWallMsg = "to replace " & wallsToReplaceIds.Item(zenlelixWallIndex).ToString
-                    Call LogChange("Added Wall", WallCreatedId, replacingWallMsg)
+                    If WallCreatedId <> ElementId.InvalidElementId Then Call LogChange("Added Wall", WallCreatedId, replacingWallMsg)
 
                     If WallCreatedId <> ElementId.InvalidElementId Then
                         ' Recording the new wall here lets AddNewWallOpenings find it as a host.
