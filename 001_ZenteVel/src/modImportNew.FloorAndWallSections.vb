@@ -21,6 +21,8 @@ Partial Module modImportNew
                 layer.MaterialId = matId
                 layers = New List(Of CompoundStructureLayer)(1)
                 layers.Add(layer)
+                cs.SetLayers(layers)
+                RevitFloorSymbol.SetCompoundStructure(cs)
                 Return True
             End If
 
@@ -58,7 +60,7 @@ Partial Module modImportNew
                 Dim requestedDeckParams = New DeckProfileParameters(deckParameters(3).DValue, deckParameters(5).DValue, deckParameters(2).DValue, deckParameters(4).DValue)
                 Dim originalDeckProfileType = DirectCast(GetElementFromRevitID(layers(indexOfDeckLayer).DeckProfileId), FamilySymbol)
                 Dim originalDeckParams As New DeckProfileParameters()
-                Dim originalDeckParamsDefined As Boolean = (GetDeckProfileParameters(originalDeckProfileType, originalDeckParams))
+                Dim originalDeckParamsDefined As Boolean = (originalDeckProfileType IsNot Nothing AndAlso GetDeckProfileParameters(originalDeckProfileType, originalDeckParams))
                 ' If the current profile lacks height, width or spacing, it is treated as not
                 ' matching and is replaced when a matching profile exists.
                 Dim deckReqsAlreadySatisfied As Boolean = (originalDeckParamsDefined AndAlso (requestedDeckParams = originalDeckParams))
