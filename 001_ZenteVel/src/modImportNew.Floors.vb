@@ -37,7 +37,7 @@ Partial Module modImportNew
                 If (ZENLELIXFloors(j).IsOpening) Or (ZENLELIXFloors(j).NumberPoints <= 2) Then Continue For
                 ID = ElementId.InvalidElementId
                 addedCount += 1
-                StatusForm.lbl.Text = "Adding Floor...(" & Trim(Str(addedCount)) & "/" & Trim(Str(NumberRevitFloors)) & ")"
+                StatusForm.lbl.Text = "Adding Floor...(" & Trim(Str(addedCount)) & "/" & Trim(Str(count)) & ")"
                 StatusForm.Refresh()
                 If ZENLELIXFloors(j).IsSloped Then
                     ID = AddOneZENLELIXSlab(AutodeskModel, ZENLELIXFloors(j), j, zenlelixArcs)
@@ -219,6 +219,7 @@ Partial Module modImportNew
 
             Return newOpening.Id
         Catch ex As Exception
+            AddWarning(ex.Message, 0, "add new floor opening")
         End Try
         AddOneZENLELIXFloorOpening = ElementId.InvalidElementId
     End Function
