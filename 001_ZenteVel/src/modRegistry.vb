@@ -104,6 +104,10 @@ Module modRegistry
             iRet = RegQueryValueEx(iKeyVal, "", 0, REG_SZ, "", lDataBufferSize)
             ProgramPath = Space(lDataBufferSize)
             iRet = RegQueryValueEx(iKeyVal, "", 0, REG_SZ, ProgramPath, lDataBufferSize)
+            If iRet <> ERROR_SUCCESS Or lDataBufferSize < 1 Then
+                RegCloseKey(iKeyVal)
+                GoTo GetFileRevitExit
+            End If
             ' The size returned includes the terminating null, which is cut off here.
             ProgramPath = Left(ProgramPath, lDataBufferSize - 1)
             RegCloseKey(iKeyVal)
@@ -126,6 +130,10 @@ Module modRegistry
             iRet = RegQueryValueEx(iKeyVal, "", 0, REG_SZ, "", lDataBufferSize)
             spath = Space(lDataBufferSize)
             iRet = RegQueryValueEx(iKeyVal, "", 0, REG_SZ, spath, lDataBufferSize)
+            If iRet <> ERROR_SUCCESS Or lDataBufferSize < 1 Then
+                RegCloseKey(iKeyVal)
+                GoTo GetFileRevitExit
+            End If
             spath = Left(spath, lDataBufferSize - 1)
             RegCloseKey(iKeyVal)
             ' "/AUTOMATION" is 11 characters. "C:\p\prog.exe /AUTOMATION" becomes "C:\p\prog.exe
@@ -218,7 +226,7 @@ GetFileRevitExit:
         RegistryQueryValue = False ' default returned value
 
         'open db registry key
-        lResult = RegOpenKeyEx(rootkey, qkey, 0, KEY_ALL_ACCESS, nKeyHandle)
+        lResult = RegOpenKeyEx(rootkey, qkey, 0, KEY_READ, nKeyHandle)
 
         If lResult = ERROR_SUCCESS Then
             ' read buffer value
@@ -264,7 +272,7 @@ GetFileRevitExit:
         lResult = RegOpenKeyEx(rootkey, ekey, 0, KEY_ALL_ACCESS, nKeyHandle)
 
         If lResult = ERROR_SUCCESS Then
-            lResult = RegSetValueEx(nKeyHandle, vname, 0, REG_SZ, value, Len(value))
+            lResult = RegSetValueEx(nKeyHandle, vname, 0, REG_SZ, value, System.Text.Encoding.Default.GetByteCount(value) + 1)
             If lResult = ERROR_SUCCESS Then RegistryEditValue = True
             RegCloseKey(nKeyHandle)
         End If
