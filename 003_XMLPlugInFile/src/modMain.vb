@@ -59,13 +59,13 @@ Module modMain
 
         Try
             Dim XMLFIleName As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
-            Dim dllpath As String = intialpath
+            Dim dllpath As String = System.Security.SecurityElement.Escape(intialpath)
             ' This call also creates the add-ins folder when it is absent, so it is not a
             ' read-only check.
             If DirectoryExists(XMLFIleName) Then
                 XMLFIleName = XMLFIleName & "\Autodesk\Revit\Addins\2016\ZenleLixXRevit.addin"
                 ' False overwrites any existing manifest rather than appending to it.
-                Dim xmlfile As New IO.StreamWriter(Trim(XMLFIleName), False, System.Text.Encoding.Unicode)
+                Dim xmlfile As New IO.StreamWriter(Trim(XMLFIleName), False, System.Text.Encoding.UTF8)
                 Console.WriteLine(" >>   " & XMLFIleName)
                 xmlfile.WriteLine("<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "utf-8" & Chr(34) & " standalone=" & Chr(34) & "no" & Chr(34) & "?>")
                 xmlfile.WriteLine("<RevitAddIns>")

@@ -27,7 +27,6 @@ Module modHost
             Return 2
         End If
 
-        'XMLPlugInFile writes UTF-16 under an utf-8 declaration; ReadAllText goes by the byte order mark
         manifest = XDocument.Parse(File.ReadAllText(manifestFile))
         addIns = manifest.Root.Elements("AddIn").Where(Function(a) CStr(a.Attribute("Type")) = "Command").ToList()
 
