@@ -510,9 +510,8 @@ Partial Module modImport
                                 AutoDeskModel.RevitArcs, zenlelixWallIndex)
                     replacingWallMsg = ""
                     If wallsToReplaceIds.ContainsKey(zenlelixWallIndex) Then replacingWallMsg = "to replace " & wallsToReplaceIds.Item(zenlelixWallIndex).ToString
-                    If WallCreatedId <> ElementId.InvalidElementId Then Call LogChange("Added Wall", WallCreatedId, replacingWallMsg)
-
                     If WallCreatedId <> ElementId.InvalidElementId Then
+                        Call LogChange("Added Wall", WallCreatedId, replacingWallMsg)
                         ' Recording the new wall here lets AddNewWallOpenings find it as a host.
                         etabsWallsInRevit(zenlelixWallIndex) = WallCreatedId
                         Totals += 1
