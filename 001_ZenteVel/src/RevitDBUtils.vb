@@ -84,7 +84,7 @@ Module RevitDBUtils
         End If
 
         ' If the file is there,  open and try to read it
-        Dim sReader As StreamReader
+        Dim sReader As StreamReader = Nothing
         Try
             ' Add the dictionary file data to the one in Memory
             sReader = New StreamReader(exrFileSpec)
@@ -183,6 +183,8 @@ Module RevitDBUtils
             Dim mboxresponse As MsgBoxResult
             mboxresponse = MsgBox("Unable to open " & exrFileSpec & vbCrLf & "Proceed anyway?", MsgBoxStyle.OkCancel)
             Return mboxresponse = MsgBoxResult.Ok
+        Finally
+            If sReader IsNot Nothing Then sReader.Close()
         End Try
 
         Return True

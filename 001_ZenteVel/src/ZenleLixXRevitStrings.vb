@@ -109,16 +109,16 @@ Public Module ZenleLixXRevitStrings
       Dim InchNo As Double = 0
       Dim ReturnString As String = ""
 
-      ' Fix truncates toward zero, and feet are written only when positive: 5.5 gives 5' - 6" and
-      ' -2.5 gives -6". Inches are rounded to two places after the split; 12" rounded up carries
-      ' to the feet, so 5.9999 gives 6' - 0".
+      ' Fix truncates toward zero, and the sign goes with the feet when there are any: 5.5 gives
+      ' 5' - 6" and -2.5 gives -2' - 6". Inches are rounded to two places after the split; 12"
+      ' rounded up carries to the feet, so 5.9999 gives 6' - 0".
       FeetNo = CInt(Fix(InValueInFt))
       FeetNumber = InValueInFt - FeetNo
       InchNo = FeetNumber * 12
       InchNo = Math.Round(InchNo, 2)
-      If InchNo = 12 Then FeetNo += 1 : InchNo = 0
+      If Math.Abs(InchNo) = 12 Then FeetNo += CInt(Math.Sign(InchNo)) : InchNo = 0
       ReturnString = ""
-      If FeetNo > 0 Then ReturnString = CStr(FeetNo) & "' - "
+      If FeetNo <> 0 Then ReturnString = CStr(FeetNo) & "' - " : InchNo = Math.Abs(InchNo)
       ReturnString = ReturnString & CStr(InchNo) & """"
       If InchNo = 0 And FeetNo = 0 Then ReturnString = "0"
       ConvertToArchitectUnits = ReturnString

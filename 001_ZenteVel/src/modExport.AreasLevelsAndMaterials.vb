@@ -24,16 +24,16 @@ Partial Module modExport
                 Case 2 ' pin release
                     Return pinRelease
                 Case 3 ' user defined release
-                    ' User-defined releases are read in the order FY, FZ, MX, MY, MZ, FX, so FX
-                    ' sits at index 5, not index 0. GetEndFrameReleases maps list index i to IR(i
-                    ' + 1) in this order.
+                    ' User-defined releases are read in the order FX, FY, FZ, MX, MY, MZ, as in
+                    ' the fixed lists above and the start releases. GetEndFrameReleases maps list
+                    ' index i to IR(i + 1) in this order.
                     Dim templist As New List(Of Integer)(6)
+                    templist.Add(elem.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END0_RELEASE_FX).AsInteger)
                     templist.Add(elem.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END0_RELEASE_FY).AsInteger)
                     templist.Add(elem.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END0_RELEASE_FZ).AsInteger)
                     templist.Add(elem.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END0_RELEASE_MX).AsInteger)
                     templist.Add(elem.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END0_RELEASE_MY).AsInteger)
                     templist.Add(elem.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END0_RELEASE_MZ).AsInteger)
-                    templist.Add(elem.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END0_RELEASE_FX).AsInteger)
                     Return templist
                 Case Else
                     AddWarning("release code out of range", elem.Id.IntegerValue, "retrieve Revit framing member releases")
@@ -744,7 +744,7 @@ Partial Module modExport
         SetDoubleFromParameter(outMaterial.ConcreteShearStrengthReduction, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_SHEAR_STRENGTH_REDUCTION), 1)
         SetDoubleFromParameter(outMaterial.SteelMinimumYieldStress, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MINIMUM_YIELD_STRESS), ToMetricStress)
         SetDoubleFromParameter(outMaterial.SteelMinimumTensileStrength, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_MINIMUM_TENSILE_STRENGTH), ToMetricStress)
-        SetDoubleFromParameter(outMaterial.SteelReductionFactor, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_REDUCTION_FACTOR), 0.334554)
+        SetDoubleFromParameter(outMaterial.SteelReductionFactor, inMaterial.Parameter(BuiltInParameter.MATERIAL_PARAM_REDUCTION_FACTOR), 1)
         Exit Sub
     End Sub ' ExportOneMaterialFromRevitMaterialParameters
 

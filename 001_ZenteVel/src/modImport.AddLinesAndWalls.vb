@@ -454,10 +454,8 @@ Partial Module modImport
                         AddWarning("", w.Id.IntegerValue, "Location of slanted wall not updated")
                     End If
                 Catch ex As Exception
-                    ' Any exception while comparing geometry marks the wall for erasure, not just
-                    ' a warning.
-                    eraseIt = True
-                    Return Nothing
+                    ' A failed geometry comparison leaves the wall where it is, with a warning.
+                    AddWarning(ex.Message, w.Id.IntegerValue, "Update Revit Wall location")
                 End Try
 
             End If

@@ -73,7 +73,7 @@ Partial Module modImport
 
         If Not bOK Then
 
-            prm = famInstance.Parameter(DB.BuiltInParameter.STRUCTURAL_BEAM_END0_ELEVATION)
+            prm = famInstance.Parameter(DB.BuiltInParameter.ANALYTICAL_MODEL_ROTATION)
 
             If prm IsNot Nothing Then
 
