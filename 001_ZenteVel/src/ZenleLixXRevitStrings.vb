@@ -116,7 +116,7 @@ Public Module ZenleLixXRevitStrings
       FeetNumber = InValueInFt - FeetNo
       InchNo = FeetNumber * 12
       InchNo = Math.Round(InchNo, 2)
-      If Math.Abs(InchNo) = 12 Then FeetNo += CInt(Math.Sign(InchNo)) : InchNo = 0
+      If Math.Abs(InchNo) = 12 Then FeetNo += Math.Sign(InchNo) : InchNo = 0
       ReturnString = ""
       If FeetNo <> 0 Then ReturnString = CStr(FeetNo) & "' - " : InchNo = Math.Abs(InchNo)
       ReturnString = ReturnString & CStr(InchNo) & """"
